@@ -1,0 +1,53 @@
+Public NotInheritable Class ContactInfo
+    Public naam As String
+    Public type As String
+End Class
+
+''' <summary>
+''' Holds the same two fields as ContactInfo, declared in the opposite order.
+''' </summary>
+Public NotInheritable Class ContactEntry
+    Public type As String
+    Public naam As String
+End Class
+
+Public NotInheritable Class ConnectionSettings
+    Public Key As String
+    Public Label As String
+    Public Server As String
+    Public Database As String
+    Public UserName As String
+    Public Password As String
+    Public Provider As String
+
+    ''' <summary>
+    ''' Sets only server, database, user and password; Key, Label and Provider keep their previous
+    ''' values.
+    ''' </summary>
+    Public Sub SetConnectionParameters(ByVal serverNaam As String, ByVal databaseNaam As String, ByVal gebruiker As String, ByVal wachtwoord As String)
+        Server = serverNaam
+        Database = databaseNaam
+        UserName = gebruiker
+        Password = wachtwoord
+    End Sub
+End Class
+
+Public NotInheritable Class ValidationResult
+    ''' <summary>
+    ''' De eigenschap Errors bevat alle fouten die naar de buitenwereld verspreid zullen worden.
+    ''' </summary>
+    Public Property errors As ErrorDetail()
+End Class
+
+Public NotInheritable Class ErrorDetail
+    ''' <summary>
+    ''' De eigenschap path bevat de naam van de property van het formulier waarop de fout betrekking heeft. De naam van de property is hetzelfde als die in de database, en wordt gecreeerd in het aanmaken van de algemene instanties.
+    ''' </summary>
+    Public Property path As String
+
+    ''' <summary>
+    ''' De eigenschap message bevat de tekst van de fout die verspreid zal worden.
+    ''' </summary>
+    Public Property message As String
+
+End Class
