@@ -4,3 +4,30 @@
 Public NotInheritable Class AddressList
     Public adressen As List(Of Address)
 End Class
+
+Public NotInheritable Class CustomerDetail
+    Public _embedded As AddressList
+
+    ''' <summary>
+    ''' The addresses of _embedded; throws when the response has no _embedded.
+    ''' </summary>
+    Public ReadOnly Property CaseItems As List(Of Address)
+        Get
+            Return _embedded.adressen
+        End Get
+    End Property
+End Class
+
+Public NotInheritable Class Address
+    Public id As Integer
+End Class
+
+''' <summary>
+''' An address posted under a customer.
+''' </summary>
+Public NotInheritable Class CaseItem
+    Public straat As String
+    Public huisnummer As String
+    Public postcode As String
+    Public woonplaats As String
+End Class

@@ -74,8 +74,8 @@ Public NotInheritable Class DatabaseConnection
     ''' Builds a contact from the first case record of the client. Returns Nothing when the database
     ''' cannot be opened, no record exists or no number of exactly ten characters is found.
     ''' </summary>
-    Public Function LoadPhoneContact(ByVal klantnummer As Int64) As PhoneContact
-        Dim contact As PhoneContact = New PhoneContact
+    Public Function LoadPhoneContact(ByVal klantnummer As Int64) As ContactInfo
+        Dim contact As ContactInfo = New ContactInfo
         Dim sqlString As String
         Dim daData As OdbcDataAdapter
         Dim aantal As Int64
@@ -511,6 +511,151 @@ Public NotInheritable Class DatabaseConnection
                 cmdToExecute.ExecuteNonQuery()
             End If
         End If
+    End Function
+
+    ''' <summary>
+    ''' Runs a query with one ? for the client number and returns its reader on the first row, or
+    ''' Nothing when the database cannot be opened or no row exists. The caller closes the reader.
+    ''' </summary>
+    Private Function eersteRijOphalen(ByVal sqlString As String, ByVal klantnummer As Int64) As OdbcDataReader
+        If openDatabase() Then
+            Dim cmdToExecute As OdbcCommand = New OdbcCommand(sqlString, Connection)
+            cmdToExecute.Parameters.AddWithValue("klantnummer", klantnummer)
+
+            Dim reader As OdbcDataReader = cmdToExecute.ExecuteReader()
+            If reader.Read() Then
+                Return reader
+            End If
+            reader.Close()
+        End If
+
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' Haalt de gegevens voor een nieuw dossier op. Without a row in dossiers the omschrijving stays
+    ''' Nothing.
+    ''' </summary>
+    Public Function LoadNewCase(ByVal klantnummer As Int64) As NewCase
+        Dim dossier As New NewCase
+        Dim reader As OdbcDataReader = eersteRijOphalen("SELECT omschrijving FROM dossiers WHERE klantnummer = ?", klantnummer)
+
+        If Not reader Is Nothing Then
+            dossier.omschrijving = BekijkKolomWaarde(Of String)(reader.GetValue(0))
+            reader.Close()
+        End If
+
+        Return dossier
+    End Function
+
+    ''' <summary>
+    ''' Haalt de persoonsgegevens van een klant op; the birth date as yyyy-MM-dd.
+    ''' </summary>
+    Public Function LoadPersonDetails(ByVal klantnummer As Int64) As PersonDetails
+        Dim persoon As New PersonDetails
+        Dim reader As OdbcDataReader = eersteRijOphalen("SELECT geslacht, initialen, titel, voornaam, tussenvoegsel, achternaam, bsn, geboortedatum, burgerlijkestaat FROM klantdossiers WHERE klantnummer = ?", klantnummer)
+
+        If Not reader Is Nothing Then
+            persoon.geslacht = BekijkKolomWaarde(Of String)(reader.GetValue(0))
+            persoon.initialen = BekijkKolomWaarde(Of String)(reader.GetValue(1))
+            persoon.titel = BekijkKolomWaarde(Of String)(reader.GetValue(2))
+            persoon.voornaam = BekijkKolomWaarde(Of String)(reader.GetValue(3))
+            persoon.tussenvoegsel = BekijkKolomWaarde(Of String)(reader.GetValue(4))
+            persoon.achternaam = BekijkKolomWaarde(Of String)(reader.GetValue(5))
+            persoon.bsn = BekijkKolomWaarde(Of String)(reader.GetValue(6))
+            persoon.geboortedatum = ValidateEnFormatteerWaarde(Of String)(reader.GetValue(7), "NULL", "yyyy-MM-dd")
+            persoon.burgerlijkestaat = BekijkKolomWaarde(Of String)(reader.GetValue(8))
+            reader.Close()
+        End If
+
+        Return persoon
+    End Function
+
+    ''' <summary>
+    ''' Haalt het adres van een klant op.
+    ''' </summary>
+    Public Function LoadCaseItem(ByVal klantnummer As Int64) As CaseItem
+        Dim adres As New CaseItem
+        Dim reader As OdbcDataReader = eersteRijOphalen("SELECT straat, huisnummer, postcode, woonplaats FROM klantdossiers WHERE klantnummer = ?", klantnummer)
+
+        If Not reader Is Nothing Then
+            adres.straat = BekijkKolomWaarde(Of String)(reader.GetValue(0))
+            adres.huisnummer = BekijkKolomWaarde(Of String)(reader.GetValue(1))
+            adres.postcode = BekijkKolomWaarde(Of String)(reader.GetValue(2))
+            adres.woonplaats = BekijkKolomWaarde(Of String)(reader.GetValue(3))
+            reader.Close()
+        End If
+
+        Return adres
+    End Function
+
+    ''' <summary>
+    ''' Haalt het e-mailadres van een klant op; Nothing when the client has none.
+    ''' </summary>
+    Public Function LoadContactInfo(ByVal klantnummer As Int64) As ContactInfo
+        Dim contact As ContactInfo = Nothing
+        Dim reader As OdbcDataReader = eersteRijOphalen("SELECT email FROM klantdossiers WHERE klantnummer = ?", klantnummer)
+
+        If Not reader Is Nothing Then
+            Dim email As String = ValidateEnFormatteerWaarde(Of String)(reader.GetValue(0), String.Empty, String.Empty)
+            If email.Length > 0 Then
+                contact = New ContactInfo
+                contact.naam = email
+                contact.type = "email"
+            End If
+            reader.Close()
+        End If
+
+        Return contact
+    End Function
+
+    ''' <summary>
+    ''' Haalt de notitie van een klant op; Nothing when the client has none.
+    ''' </summary>
+    Public Function LoadNote(ByVal klantnummer As Int64) As NoteRequest
+        Dim notitie As NoteRequest = Nothing
+        Dim reader As OdbcDataReader = eersteRijOphalen("SELECT notitie FROM klantdossiers WHERE klantnummer = ?", klantnummer)
+
+        If Not reader Is Nothing Then
+            Dim tekst As String = ValidateEnFormatteerWaarde(Of String)(reader.GetValue(0), String.Empty, String.Empty)
+            If tekst.Length > 0 Then
+                notitie = New NoteRequest
+                notitie.tekst = tekst
+            End If
+            reader.Close()
+        End If
+
+        Return notitie
+    End Function
+
+    ''' <summary>
+    ''' Haalt de aanvraag van een dossier op and links the applicant and partner (a partner id of 0
+    ''' is left out), the address as correspondence address and the task item as existing proposal.
+    ''' </summary>
+    Public Function LoadLoanApplication(ByVal klantnummer As Int64, ByVal aanvragerId As Int64, ByVal partnerId As Int64, ByVal adresId As Int64, ByVal propositieId As Int64) As LoanApplication
+        Dim aanvraag As New LoanApplication
+        Dim reader As OdbcDataReader = eersteRijOphalen("SELECT omschrijving, contractnummer, leenbedrag, termijnbedrag, theoretischeLooptijd, aanvraagVerzonden FROM dossiers WHERE klantnummer = ?", klantnummer)
+
+        If Not reader Is Nothing Then
+            aanvraag.omschrijving = BekijkKolomWaarde(Of String)(reader.GetValue(0))
+            aanvraag.contractnummer = BekijkKolomWaarde(Of String)(reader.GetValue(1))
+            aanvraag.leenbedrag = BekijkKolomWaarde(Of Decimal)(reader.GetValue(2))
+            aanvraag.termijnbedrag = BekijkKolomWaarde(Of Decimal)(reader.GetValue(3))
+            aanvraag.theoretischeLooptijd = BekijkKolomWaarde(Of Integer)(reader.GetValue(4))
+            aanvraag.aanvraagVerzonden = ValidateEnFormatteerWaarde(Of String)(reader.GetValue(5), "NULL", "yyyy-MM-dd")
+            reader.Close()
+        End If
+
+        aanvraag.aanvragersParticulier = New List(Of ApplicantReference)
+        aanvraag.aanvragersParticulier.Add(New ApplicantReference With {.id = aanvragerId})
+        If partnerId > 0 Then
+            aanvraag.aanvragersParticulier.Add(New ApplicantReference With {.id = partnerId})
+        End If
+        aanvraag.eersteAanvrager = New PrimaryApplicant With {.id = aanvragerId}
+        aanvraag.correspondentieadres = New AddressReference With {.id = adresId}
+        aanvraag.bestaandePropositie = New ExistingProposalReference With {.id = propositieId}
+
+        Return aanvraag
     End Function
 #End Region
 End Class

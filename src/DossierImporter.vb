@@ -108,7 +108,7 @@ Friend NotInheritable Class DossierImporter
 
                                         apiConnection.SetConnectionParameters(StringCatalog.GetString(937904605), StringCatalog.GetString(937904158), StringCatalog.GetString(937904145), StringCatalog.GetString(937904137))
 
-                                        Dim phone As PhoneContact = database.LoadPhoneContact(record.ReferenceNumber)
+                                        Dim phone As ContactInfo = database.LoadPhoneContact(record.ReferenceNumber)
                                         If Not phone Is Nothing Then
                                             AddRegistration(token.access_token, dossierId, applicantId, phone)
                                         End If
@@ -202,7 +202,7 @@ Friend NotInheritable Class DossierImporter
                                     partnerId = UploadDocument(token.access_token, dossierId, partner, StringCatalog.GetString(937904534))
 
                                     If partnerId > 0 Then
-                                        Dim partnerPhone As PhoneContact = database.LoadPhoneContact(record.SecondaryReferenceNumber)
+                                        Dim partnerPhone As ContactInfo = database.LoadPhoneContact(record.SecondaryReferenceNumber)
                                         If Not partnerPhone Is Nothing Then
                                             AddRegistration(token.access_token, dossierId, partnerId, partnerPhone)
                                         End If
@@ -294,7 +294,7 @@ Friend NotInheritable Class DossierImporter
                 ' is not refetched here.
                 If suffix = StringCatalog.GetString(937904093) Then
                     apiConnection.Key = SettingsAccessor.Settings.Username2
-                    apiConnection.Label = PasswordProtector.Decrypt(SettingsAccessor.Settings.Password2)
+                    apiConnection.Label = IniFileHelper.ShiftAsciiHalf(SettingsAccessor.Settings.Password2)
                     apiConnection.Provider = SettingsAccessor.Settings.ApiBaseUrl2
                 End If
 
@@ -469,7 +469,7 @@ Friend NotInheritable Class DossierImporter
                                     caseItemId = AddCaseItem(token.access_token, dossierId, applicantId, item)
 
                                     If caseItemId > 0 Then
-                                        Dim phone As PhoneContact = database.LoadPhoneContact(record.ReferenceNumber)
+                                        Dim phone As ContactInfo = database.LoadPhoneContact(record.ReferenceNumber)
                                         If Not phone Is Nothing Then
                                             AddRegistration(token.access_token, dossierId, applicantId, phone)
                                         End If
@@ -581,7 +581,7 @@ Friend NotInheritable Class DossierImporter
 
                     If suffix = StringCatalog.GetString(937904093) Then
                         apiConnection.Key = SettingsAccessor.Settings.Username2
-                        apiConnection.Label = PasswordProtector.Decrypt(SettingsAccessor.Settings.Password2)
+                        apiConnection.Label = IniFileHelper.ShiftAsciiHalf(SettingsAccessor.Settings.Password2)
                         apiConnection.Provider = SettingsAccessor.Settings.ApiBaseUrl2
                     End If
 
@@ -837,7 +837,7 @@ Friend NotInheritable Class DossierImporter
     ''' <summary>
     ''' Posts phone data under one customer of the dossier and returns the created id, or 0.
     ''' </summary>
-    Public Function AddRegistration(token As String, dossierId As Long, customerId As Long, phone As PhoneContact) As Long
+    Public Function AddRegistration(token As String, dossierId As Long, customerId As Long, phone As ContactInfo) As Long
         Dim createdId As Long = 0
 
         Dim client As New RestClient(apiConnection.Provider)

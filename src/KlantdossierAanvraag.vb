@@ -92,3 +92,35 @@ End Class
 Public NotInheritable Class AddressReference
     Public id As Integer
 End Class
+
+Public NotInheritable Class ApplicationStatus
+    Public id As Integer
+End Class
+
+Public NotInheritable Class ClosingUser
+    Public id As Integer
+End Class
+
+Public NotInheritable Class FileOwnerGroup
+    Public id As Integer
+End Class
+
+Public NotInheritable Class IntroducerOrganisation
+    Public id As Integer
+End Class
+
+Public NotInheritable Class PrimaryApplicant
+    Public id As Integer
+End Class
+
+Public NotInheritable Class InsuranceCompany
+    Public id As Integer
+End Class
+
+Public NotInheritable Class PurchaseChannel
+    Public id As Integer
+End Class
+
+Public NotInheritable Class ProductArticle
+    Public id As Integer
+End Class

@@ -51,3 +51,33 @@ Public NotInheritable Class ErrorDetail
     Public Property message As String
 
 End Class
+
+Public NotInheritable Class TokenResponse
+    Public access_token As String
+End Class
+
+Public NotInheritable Class OwnerAssignment
+    Public id As Integer
+    Public type As String
+End Class
+
+Public NotInheritable Class NameRequest
+    Public naam As String
+End Class
+
+''' <summary>
+''' Posted empty with an action.
+''' </summary>
+Public NotInheritable Class ParameterSet
+End Class
+
+Public NotInheritable Class ValidationErrorResponse
+    Public _embedded As ValidationResult
+End Class
+
+Public Enum TBEnum
+    ''' <summary>
+    ''' The number in the ODBC data source name, FasterWeb1.
+    ''' </summary>
+    user_id = 1
+End Enum

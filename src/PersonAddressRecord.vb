@@ -139,3 +139,9 @@ Public NotInheritable Class PersonAddressRecord
         _extraData = value
     End Sub
 End Class
+
+''' <summary>
+''' Extra data of a PersonAddressRecord; nothing reads its content.
+''' </summary>
+Public NotInheritable Class ExtraDataRecord
+End Class
