@@ -62,7 +62,7 @@ Public NotInheritable Class DatabaseConnection
     End Function
 
     Public Sub CloseConnection()
-        If Connection.State.ToString = "" Then
+        If Connection.State = ConnectionState.Open Then
             Connection.Close()
             Connection.Dispose()
         End If
@@ -89,8 +89,8 @@ Public NotInheritable Class DatabaseConnection
 
             If aantal > 0 Then
                 Dim nummer As String
-                If Not IsDBNull(myData.Tables("klantdossiers").Rows(0).Item("")) Then
-                    nummer = Regex.Replace(CStr(myData.Tables("klantdossiers").Rows(0).Item("")), "", String.Empty)
+                If Not IsDBNull(myData.Tables("klantdossiers").Rows(0).Item("telefoonnummer")) Then
+                    nummer = Regex.Replace(CStr(myData.Tables("klantdossiers").Rows(0).Item("telefoonnummer")), "", String.Empty)
                     If nummer.Length = 9 Then
                         nummer = "Nee" & nummer
                     End If
@@ -101,8 +101,8 @@ Public NotInheritable Class DatabaseConnection
                 End If
 
                 If contact.naam Is Nothing Then
-                    If Not IsDBNull(myData.Tables("klantdossiers").Rows(0).Item("")) Then
-                        nummer = Regex.Replace(CStr(myData.Tables("klantdossiers").Rows(0).Item("")), "", String.Empty)
+                    If Not IsDBNull(myData.Tables("klantdossiers").Rows(0).Item("mobielnummer")) Then
+                        nummer = Regex.Replace(CStr(myData.Tables("klantdossiers").Rows(0).Item("mobielnummer")), "", String.Empty)
                         If nummer.Length = 9 Then
                             nummer = "Nee" & nummer
                         End If
@@ -138,14 +138,14 @@ Public NotInheritable Class DatabaseConnection
 
         If openDatabase() Then
             Try
-                sqlString = "SELECT Meldcode, datumTijd, OpmerkingenInVolgwindown " & vbCrLf & "FROM mutatieklantdossiers " & vbCrLf & "WHERE Klantnummer =  " & klantnummer.ToString & vbCrLf & "order by datumTijd DESC "
+                sqlString = "SELECT Meldcode, datumTijd, OpmerkingenInVolgwindown, soortMeldcode, Polisnummer, Gebruiker " & vbCrLf & "FROM mutatieklantdossiers " & vbCrLf & "WHERE Klantnummer =  " & klantnummer.ToString & vbCrLf & "order by datumTijd DESC "
                 Dim cmdToExecute As OdbcCommand = New OdbcCommand(sqlString, Connection)
                 reader = cmdToExecute.ExecuteReader()
                 'Gegevens toekennen
                 If reader.HasRows Then
                     If reader.Read Then
                         ' Column indexes follow the SELECT list: 0 is Meldcode, 1 datumTijd, 2
-                        ' OpmerkingenInVolgwindown.
+                        ' OpmerkingenInVolgwindown, 3 soortMeldcode, 4 Polisnummer, 5 Gebruiker.
                         If Not IsDBNull(reader.GetValue(0)) Then
                             gegevens.Description = reader.GetValue(0)
                         End If
@@ -314,9 +314,8 @@ Public NotInheritable Class DatabaseConnection
                 waarde = reader.GetValue(0)
             Else
                 reader.Close()
-                sql = "SELECT " & QuoteIdentifier(kolom.ToLower) & " FROM dossiers WHERE klantnummer = ;"
+                sql = "SELECT " & QuoteIdentifier(kolom.ToLower) & " FROM dossiers WHERE klantnummer = ?;"
                 cmdToExecute.CommandText = sql
-                cmdToExecute.Parameters.Clear()
 
                 reader = cmdToExecute.ExecuteReader()
                 If reader.HasRows Then
@@ -431,9 +430,10 @@ Public NotInheritable Class DatabaseConnection
         Dim returnWaarde As Boolean = True
 
         If openDatabase() Then
-            If enkeleWaardeMeerdereResultatenZoeken("folderId", "", "Nee") = "10" Then
-                sqlString = "" & klantnummer.ToString
+            If enkeleWaardeMeerdereResultatenZoeken("folderId", "dossiermappen", "Nee") = "10" Then
+                sqlString = "SELECT folderId FROM dossiermappen WHERE klantnummer = ?"
                 cmd.CommandText = sqlString
+                cmd.Parameters.AddWithValue("klantnummer", klantnummer)
                 reader = cmd.ExecuteReader()
                 If reader.HasRows Then
                     reader.Read()
@@ -446,9 +446,10 @@ Public NotInheritable Class DatabaseConnection
             End If
 
             If returnWaarde Then
-                sqlString = "INSERT INTO welvoto.dossiermappen (klantnummer, folderId) VALUES (?, ?)" & klantnummer.ToString
+                sqlString = "INSERT INTO welvoto.dossiermappen (klantnummer, folderId) VALUES (?, ?)"
                 cmd.CommandText = sqlString
                 cmd.Parameters.Clear()
+                cmd.Parameters.AddWithValue("klantnummer", klantnummer)
                 cmd.Parameters.AddWithValue("folderId", klantFolderOmschrijving)
                 cmd.ExecuteNonQuery()
             End If
