@@ -1,7 +1,8 @@
 Namespace My
 
     ''' <summary>
-    ''' The program's settings, read from App.exe.config; the attributes give the same defaults.
+    ''' The program's settings, read from the applicationSettings of App.exe.config; the attributes
+    ''' give the same defaults.
     ''' Passwords are stored encoded with IniFileHelper.ShiftAsciiHalf.
     ''' </summary>
     Partial Friend NotInheritable Class MySettings
@@ -15,24 +16,18 @@ Namespace My
             End Get
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("True")> _
-        Public Property SearchContractNr() As Boolean
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("True")> _
+        Public ReadOnly Property SearchContractNr() As Boolean
             Get
                 Return CType(Me("SearchContractNr"), Boolean)
             End Get
-            Set(ByVal value As Boolean)
-                Me("SearchContractNr") = value
-            End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("0")> _
-        Public Property WorkflowId() As Integer
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("0")> _
+        Public ReadOnly Property WorkflowId() As Integer
             Get
                 Return CType(Me("WorkflowId"), Integer)
             End Get
-            Set(ByVal value As Integer)
-                Me("WorkflowId") = value
-            End Set
         End Property
 
         <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:5080/")> _
