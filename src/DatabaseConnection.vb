@@ -591,42 +591,42 @@ Public NotInheritable Class DatabaseConnection
     End Function
 
     ''' <summary>
-    ''' Haalt het e-mailadres van een klant op; Nothing when the client has none.
+    ''' The text of the first column of the first row, or an empty string when there is none.
     ''' </summary>
-    Public Function LoadContactInfo(ByVal klantnummer As Int64) As ContactInfo
-        Dim contact As ContactInfo = Nothing
-        Dim reader As OdbcDataReader = eersteRijOphalen("SELECT email FROM klantdossiers WHERE klantnummer = ?", klantnummer)
+    Private Function tekstOphalen(ByVal sqlString As String, ByVal klantnummer As Int64) As String
+        Dim tekst As String = String.Empty
+        Dim reader As OdbcDataReader = eersteRijOphalen(sqlString, klantnummer)
 
         If Not reader Is Nothing Then
-            Dim email As String = ValidateEnFormatteerWaarde(Of String)(reader.GetValue(0), String.Empty, String.Empty)
-            If email.Length > 0 Then
-                contact = New ContactInfo
-                contact.naam = email
-                contact.type = "email"
-            End If
+            tekst = ValidateEnFormatteerWaarde(Of String)(reader.GetValue(0), String.Empty, String.Empty)
             reader.Close()
         End If
 
-        Return contact
+        Return tekst
+    End Function
+
+    ''' <summary>
+    ''' Haalt het e-mailadres van een klant op; Nothing when the client has none.
+    ''' </summary>
+    Public Function LoadContactInfo(ByVal klantnummer As Int64) As ContactInfo
+        Dim email As String = tekstOphalen("SELECT email FROM klantdossiers WHERE klantnummer = ?", klantnummer)
+
+        If email.Length = 0 Then
+            Return Nothing
+        End If
+        Return New ContactInfo With {.naam = email, .type = "email"}
     End Function
 
     ''' <summary>
     ''' Haalt de notitie van een klant op; Nothing when the client has none.
     ''' </summary>
     Public Function LoadNote(ByVal klantnummer As Int64) As NoteRequest
-        Dim notitie As NoteRequest = Nothing
-        Dim reader As OdbcDataReader = eersteRijOphalen("SELECT notitie FROM klantdossiers WHERE klantnummer = ?", klantnummer)
+        Dim tekst As String = tekstOphalen("SELECT notitie FROM klantdossiers WHERE klantnummer = ?", klantnummer)
 
-        If Not reader Is Nothing Then
-            Dim tekst As String = ValidateEnFormatteerWaarde(Of String)(reader.GetValue(0), String.Empty, String.Empty)
-            If tekst.Length > 0 Then
-                notitie = New NoteRequest
-                notitie.tekst = tekst
-            End If
-            reader.Close()
+        If tekst.Length = 0 Then
+            Return Nothing
         End If
-
-        Return notitie
+        Return New NoteRequest With {.tekst = tekst}
     End Function
 
     ''' <summary>

@@ -13,6 +13,11 @@ Module ApiStandIn
     Private ReadOnly tokens As New HashSet(Of String)
     Private ReadOnly accounts As New Dictionary(Of String, String)
     Private lastId As Integer
+    ''' <summary>
+    ''' A path under a dossier: the shortest dossier id after which the rest is one the importer
+    ''' writes.
+    ''' </summary>
+    Private ReadOnly dossierRoute As New Regex("^" & Escaped(937902786) & "(?<d>\d+?)(?<rest>|" & Escaped(937902753) & "|" & Escaped(937903051) & "(?<c>\d+?)(?:" & Escaped(937903023) & "|" & Escaped(937902261) & "|" & Escaped(937902185) & "|" & Escaped(937902123) & ")|" & Escaped(937902470) & "|" & Escaped(937902401) & "|" & Escaped(937910221) & "|" & Escaped(937902337) & "(?<i>\d+?)" & Escaped(937909990) & ")$")
 
     Private Class Reply
         Public Status As Integer
@@ -39,10 +44,10 @@ Module ApiStandIn
         listener.Start()
         Console.WriteLine("Listening on " & String.Join(" ", listener.Prefixes))
 
+        Dim basePath As String = New Uri(settings("ApiBaseUrl")).AbsolutePath
         Do
             Dim context As HttpListenerContext = listener.GetContext()
             Try
-                Dim basePath As String = New Uri(settings("ApiBaseUrl")).AbsolutePath
                 Dim reply As Reply = Answer(context.Request, context.Request.Url.AbsolutePath.Substring(basePath.Length))
                 context.Response.StatusCode = reply.Status
                 If reply.Location IsNot Nothing Then
@@ -73,8 +78,8 @@ Module ApiStandIn
 
         Dim dossiers As String = G(937902833), dossier As String = G(937902786), customers As String = G(937902753), loans As String = G(937902470)
         Dim query As Specialized.NameValueCollection = request.QueryString
-        ' The shortest dossier id after which the rest of the path is one the importer writes.
-        Dim m As Match = Regex.Match(path, "^" & Escaped(937902786) & "(?<d>\d+?)(?<rest>|" & Escaped(937902753) & "|" & Escaped(937903051) & "(?<c>\d+?)(?<sub>" & Escaped(937903023) & "|" & Escaped(937902261) & "|" & Escaped(937902185) & "|" & Escaped(937902123) & ")|" & Escaped(937902470) & "|" & Escaped(937902401) & "|" & Escaped(937910221) & "|" & Escaped(937902337) & "(?<i>\d+?)" & Escaped(937909990) & ")$")
+        Dim m As Match = dossierRoute.Match(path)
+        Dim found As JObject = If(m.Success, Find(dossiers, m.Groups("d").Value), Nothing)
         Dim dossierPath As String = dossier & m.Groups("d").Value
         Dim rest As String = m.Groups("rest").Value
 
@@ -89,10 +94,9 @@ Module ApiStandIn
             Return Embedded("klantdossiers", Items(dossiers))
         ElseIf path = dossier Then
             Return Search(query)
-        ElseIf Not m.Success OrElse Find(dossiers, m.Groups("d").Value) Is Nothing Then
+        ElseIf found Is Nothing Then
             Return New Reply With {.Status = 404}
         ElseIf rest.Length = 0 Then
-            Dim found As JObject = Find(dossiers, m.Groups("d").Value)
             If request.HttpMethod = "PATCH" Then
                 Dim changes As JObject = Parse(body)
                 If changes Is Nothing Then
