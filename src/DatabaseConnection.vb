@@ -92,7 +92,7 @@ Public NotInheritable Class DatabaseConnection
                 If Not IsDBNull(myData.Tables("klantdossiers").Rows(0).Item("telefoonnummer")) Then
                     nummer = Regex.Replace(CStr(myData.Tables("klantdossiers").Rows(0).Item("telefoonnummer")), "", String.Empty)
                     If nummer.Length = 9 Then
-                        nummer = "Nee" & nummer
+                        nummer = "0" & nummer
                     End If
                     If nummer.Length = 10 Then
                         contact.naam = nummer
@@ -104,7 +104,7 @@ Public NotInheritable Class DatabaseConnection
                     If Not IsDBNull(myData.Tables("klantdossiers").Rows(0).Item("mobielnummer")) Then
                         nummer = Regex.Replace(CStr(myData.Tables("klantdossiers").Rows(0).Item("mobielnummer")), "", String.Empty)
                         If nummer.Length = 9 Then
-                            nummer = "Nee" & nummer
+                            nummer = "0" & nummer
                         End If
                         If nummer.Length = 10 Then
                             contact.naam = nummer
@@ -203,6 +203,7 @@ Public NotInheritable Class DatabaseConnection
                     SVN = reader.GetValue(0)
                 End If
             End If
+            reader.Close()
         End If
 
         Return SVN
@@ -250,8 +251,8 @@ Public NotInheritable Class DatabaseConnection
                         sql = "INSERT INTO mutatieklantdossiers (Klantnummer, Polisnummer, Meldcode, soortMeldcode, Datumtijd, OpmerkingeninVolgwindown, Gebruiker) VALUES (?, ?, ?, ?, ?, ?, ?)"
                         cmdToExecute.CommandText = sql
                         cmdToExecute.Parameters.Clear()
-                        cmdToExecute.Parameters.AddWithValue("Klantnummer", polisnummer)
-                        cmdToExecute.Parameters.AddWithValue("1", 1)
+                        cmdToExecute.Parameters.AddWithValue("Klantnummer", klantnummer)
+                        cmdToExecute.Parameters.AddWithValue("Polisnummer", polisnummer)
                         cmdToExecute.Parameters.AddWithValue("2", 0)
                         cmdToExecute.Parameters.AddWithValue("soortmeldcode", 4)
                         cmdToExecute.Parameters.AddWithValue("datumtijd", Now)
@@ -411,9 +412,9 @@ Public NotInheritable Class DatabaseConnection
             ' As with every OdbcCommand, values bind to the ? markers in the order they are added,
             ' not by name.
             cmdToExecute.Parameters.Clear()
+            cmdToExecute.Parameters.AddWithValue("klantnummer", klantnummer)
             cmdToExecute.Parameters.AddWithValue("aanpassing", kolom)
             cmdToExecute.Parameters.AddWithValue("waarde", waarde)
-            cmdToExecute.Parameters.AddWithValue("klantnummer", klantnummer)
             cmdToExecute.Parameters.AddWithValue("userid", user_id)
             cmdToExecute.Parameters.AddWithValue("oudewaarde", oudewaarde)
             cmdToExecute.ExecuteNonQuery()
@@ -476,9 +477,9 @@ Public NotInheritable Class DatabaseConnection
                 reader.Read()
                 If Not IsDBNull(reader.GetValue(0)) Then
                     reader_result = reader.GetValue(0)
-                    reader.Close()
                 End If
             End If
+            reader.Close()
         End If
 
         Return reader_result
@@ -490,7 +491,7 @@ Public NotInheritable Class DatabaseConnection
         Dim folderId As Int64
 
         If openDatabase() Then
-            sqlString = "SELECT COUNT(id) AS folderId FROM dossiermappen WHERE klantnummer = " & klantnummer.ToString & " AND omschrijving ='Hoofdfolder'"
+            sqlString = "SELECT id AS folderId FROM dossiermappen WHERE klantnummer = " & klantnummer.ToString & " AND omschrijving ='Hoofdfolder'"
             Dim cmdToExecute As OdbcCommand = New OdbcCommand(sqlString, Connection)
             reader = cmdToExecute.ExecuteReader
             If reader.HasRows Then
@@ -501,14 +502,14 @@ Public NotInheritable Class DatabaseConnection
             End If
             reader.Close()
 
-            ' folderId holds a COUNT, so it is 0 and the update is skipped when the client has no
+            ' folderId holds the row id, so it is 0 and the update is skipped when the client has no
             ' folder described as Hoofdfolder.
             If folderId > 0 Then
                 sqlString = "Update dossiermappen SET omschrijving = ? WHERE id = ?"
                 cmdToExecute.CommandText = sqlString
                 cmdToExecute.Parameters.Clear()
-                cmdToExecute.Parameters.AddWithValue("Klantnummer", folderId)
                 cmdToExecute.Parameters.AddWithValue("DBUser", klantFolderOmschrijving)
+                cmdToExecute.Parameters.AddWithValue("Klantnummer", folderId)
                 cmdToExecute.ExecuteNonQuery()
             End If
         End If

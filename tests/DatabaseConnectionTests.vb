@@ -20,7 +20,7 @@ Public Class DatabaseConnectionTests
     End Sub
 
     <Fact>
-    Public Sub LoadPhoneContactTakesATenDigitNumberElseNothing()
+    Public Sub LoadPhoneContactTakesATenDigitNumberOrANineDigitOneWithItsZeroElseNothing()
         For Each klantnummer In {802, 803, 804}
             TestDatabase.Clear(klantnummer)
         Next
@@ -28,7 +28,7 @@ Public Class DatabaseConnectionTests
 
         Assert.Equal("0301234567", New DatabaseConnection().LoadPhoneContact(802).naam)
         Assert.Equal("0612345678", New DatabaseConnection().LoadPhoneContact(803).naam)
-        Assert.Null(New DatabaseConnection().LoadPhoneContact(804))
+        Assert.Equal("0301234567", New DatabaseConnection().LoadPhoneContact(804).naam)
         Assert.Null(New DatabaseConnection().LoadPhoneContact(899))
     End Sub
 
@@ -43,12 +43,11 @@ Public Class DatabaseConnectionTests
     <Fact>
     Public Sub UpdateRecordStatusAddsAMutationRow()
         TestDatabase.Clear(806)
-        TestDatabase.Clear(8060)
         TestDatabase.Run("INSERT INTO klantdossiers (klantnummer, VersaldeKredietnummer, opmerkingenInVolgwindow) VALUES (806, 8060, 7)")
 
         Call New DatabaseConnection().UpdateRecordStatus(806)
 
-        Assert.Equal("1|0|4|7|Rekening- of polisnummer aangepast", TestDatabase.Scalar("SELECT CONCAT_WS('|', Polisnummer, Meldcode, soortMeldcode, OpmerkingeninVolgwindown, Gebruiker) FROM mutatieklantdossiers WHERE Klantnummer = 8060"))
+        Assert.Equal("8060|0|4|7|Rekening- of polisnummer aangepast", TestDatabase.Scalar("SELECT CONCAT_WS('|', Polisnummer, Meldcode, soortMeldcode, OpmerkingeninVolgwindown, Gebruiker) FROM mutatieklantdossiers WHERE Klantnummer = 806"))
     End Sub
 
     <Fact>
@@ -79,16 +78,26 @@ Public Class DatabaseConnectionTests
 
         Call New DatabaseConnection().InsertRecord(810, "code", "melding", 81000, "oud")
 
-        Assert.Equal("code|melding|810|oud", TestDatabase.Scalar("SELECT CONCAT_WS('|', Klantnummer, aanpassing, waarde, oudewaarde) FROM handmatigeaanpassingen WHERE userid = 81000"))
+        Assert.Equal("810|code|melding|oud", TestDatabase.Scalar("SELECT CONCAT_WS('|', Klantnummer, aanpassing, waarde, oudewaarde) FROM handmatigeaanpassingen WHERE userid = 81000"))
     End Sub
 
     <Fact>
-    Public Sub ReplaceAssignmentAddsTheFolderRow()
+    Public Sub ReplaceAssignmentAddsTheFolderRowElseRenamesTheMainFolder()
         TestDatabase.Clear(811)
 
         Assert.True(New DatabaseConnection().ReplaceAssignment(811, "55"))
 
         Assert.Equal("55", TestDatabase.Scalar("SELECT folderId FROM dossiermappen WHERE klantnummer = 811"))
+
+        ' The table's first row holds folder "10", and client 813 has a folder: its Hoofdfolder row
+        ' takes the description.
+        TestDatabase.Clear(813)
+        TestDatabase.Run("REPLACE INTO dossiermappen (id, klantnummer, folderId, omschrijving) VALUES (1, 813, '10', 'Map')")
+        TestDatabase.Run("INSERT INTO dossiermappen (klantnummer, folderId, omschrijving) VALUES (813, '11', 'Hoofdfolder')")
+
+        Assert.True(New DatabaseConnection().ReplaceAssignment(813, "56"))
+
+        Assert.Equal("10:Map|11:56", TestDatabase.Scalar("SELECT GROUP_CONCAT(folderId, ':', omschrijving ORDER BY id SEPARATOR '|') FROM dossiermappen WHERE klantnummer = 813"))
     End Sub
 
     <Fact>
