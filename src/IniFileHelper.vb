@@ -16,8 +16,7 @@ Public NotInheritable Class IniFileHelper
 
     Shared Function TryWriteIniValue(ByVal Path As String, ByVal Section As String, ByVal Key As String, ByVal Value As String) As Boolean
         Try
-            WritePrivateProfileString(Section, Key, Value, Path)
-            TryWriteIniValue = True
+            TryWriteIniValue = WritePrivateProfileString(Section, Key, Value, Path)
         Catch ex As Exception
             TryWriteIniValue = False
         End Try

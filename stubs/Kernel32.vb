@@ -1,7 +1,8 @@
 ''' <summary>
 ''' Stand-in for the two profile functions of Windows' kernel32 that IniFileHelper calls, which
 ''' Linux does not have. It reads and writes the sections and keys of an INI file itself, matching
-''' names without regard to case and taking "\" as a path separator, as Windows does.
+''' names without regard to case and taking "\" as a path separator, as Windows does; like Windows,
+''' it answers False, and does not throw, when the file can't be written.
 ''' </summary>
 Public Module Kernel32
     Public Function GetPrivateProfileString(ByVal section As String, ByVal key As String, ByVal defaultValue As String, ByVal returnedString As Text.StringBuilder, ByVal size As Integer, ByVal fileName As String) As Integer
@@ -37,7 +38,13 @@ Public Module Kernel32
             End If
         End If
 
-        IO.File.WriteAllLines(ProfilePath(fileName), lines)
+        Try
+            IO.File.WriteAllLines(ProfilePath(fileName), lines)
+        Catch ex As IO.IOException
+            Return False
+        Catch ex As UnauthorizedAccessException
+            Return False
+        End Try
         Return True
     End Function
 

@@ -14,7 +14,7 @@ Public Class IniFileHelperTests
     End Sub
 
     <Fact>
-    Public Sub TryWriteIniValueWritesWhatIsReadBack()
+    Public Sub TryWriteIniValueWritesWhatIsReadBackElseGivesFalse()
         IO.File.Delete(iniPath.Replace("\"c, "/"c))
 
         Assert.True(IniFileHelper.TryWriteIniValue(iniPath, "Algemeen", "TimeoutWaarde", "20"))
@@ -23,6 +23,7 @@ Public Class IniFileHelperTests
 
         Assert.Equal("30", IniFileHelper.ReadIniValue(iniPath, "Algemeen", "TimeoutWaarde", "10"))
         Assert.Equal("Ja", IniFileHelper.ReadIniValue(iniPath, "Algemeen", "Voorbeeld", "Nee"))
+        Assert.False(IniFileHelper.TryWriteIniValue(IO.Path.GetTempPath().TrimEnd("/"c) & "\ontbreekt\FWSettings.ini", "Algemeen", "TimeoutWaarde", "20"))
     End Sub
 
     <Fact>
