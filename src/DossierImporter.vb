@@ -49,6 +49,7 @@ Friend NotInheritable Class DossierImporter
         If IO.File.Exists(reportPath) Then
             IO.File.Delete(reportPath)
         End If
+        reportText = String.Empty
 
         ' With SearchContractNr on, an existing dossier is looked up by contract number, then by
         ' name and birth date. With it off, the dossier id comes from the record's remarks.
@@ -70,7 +71,10 @@ Friend NotInheritable Class DossierImporter
 
                         ' No dossier with this name and birth date either, so a new dossier,
                         ' applicant, case item and contact data are created.
-                        If nameSearch._embedded Is Nothing Then
+                        If nameSearch Is Nothing Then
+                            ' The failed search has written its status to the report; nothing is
+                            ' created.
+                        ElseIf nameSearch._embedded Is Nothing Then
                             ' GetAccessToken posts the connection values held in apiConnection, so
                             ' a new token is fetched after this switch for the calls that follow.
                             apiConnection.SetConnectionParameters(StringCatalog.GetString(937904605), StringCatalog.GetString(937904158), StringCatalog.GetString(937904145), StringCatalog.GetString(937904137))
@@ -290,12 +294,13 @@ Friend NotInheritable Class DossierImporter
                 suffix = remarks.Substring(remarks.Length - 1)
 
                 ' A matching suffix points every later call of this instance at the second
-                ' account: host, Basic user and password are all replaced. The token already held
-                ' is not refetched here.
+                ' account: host, Basic user and password are all replaced, and a token of that
+                ' account is fetched.
                 If suffix = StringCatalog.GetString(937904093) Then
                     apiConnection.Key = SettingsAccessor.Settings.Username2
                     apiConnection.Label = IniFileHelper.ShiftAsciiHalf(SettingsAccessor.Settings.Password2)
                     apiConnection.Provider = SettingsAccessor.Settings.ApiBaseUrl2
+                    token = GetAccessToken()
                 End If
 
                 ' CInt narrows the Long id; ids above 2,147,483,647 throw OverflowException here
@@ -399,6 +404,7 @@ Friend NotInheritable Class DossierImporter
         Dim recordId As Long
         Dim resultCode As String, resultMessage As String
         Dim progress As Decimal
+        Dim firstKey As String = apiConnection.Key, firstLabel As String = apiConnection.Label, firstProvider As String = apiConnection.Provider
         For index = 1 To recordCount
             ' Every record waits about one second before any request, so 250 records spend at
             ' least about 250 s in pauses.
@@ -414,8 +420,7 @@ Friend NotInheritable Class DossierImporter
             ' the clipboard held. Windows Forms Clipboard calls need an STA thread.
             Clipboard.SetText(StringCatalog.GetString(937903281) & progress.ToString)
 
-            ' resultCode is a String, so 0 is stored as "0". The remarks path never sets these, so
-            ' its result rows keep "0" and an empty message.
+            ' resultCode is a String, so 0 is stored as "0". Every path below sets it.
             resultCode = 0
             resultMessage = String.Empty
 
@@ -447,10 +452,15 @@ Friend NotInheritable Class DossierImporter
 
                 If record.StatusCode.Length > 0 Then
                     Dim contractSearch As CustomerSearchResponse = SearchCustomers(token.access_token, record.StatusCode)
-                    If contractSearch._embedded Is Nothing Then
+                    ' A failed search has written its status to the report.
+                    If contractSearch Is Nothing Then
+                        resultCode = StringCatalog.GetString(937903273)
+                    ElseIf contractSearch._embedded Is Nothing Then
                         Dim nameSearch As CustomerSearchResponse = SearchCustomersByBirthDate(token.access_token, record.Description, record.StartDate)
 
-                        If nameSearch._embedded Is Nothing Then
+                        If nameSearch Is Nothing Then
+                            ' The failed search has written its status to the report.
+                        ElseIf nameSearch._embedded Is Nothing Then
                             apiConnection.SetConnectionParameters(StringCatalog.GetString(937904605), StringCatalog.GetString(937904158), StringCatalog.GetString(937904145), StringCatalog.GetString(937904137))
 
                             token = GetAccessToken()
@@ -543,11 +553,17 @@ Friend NotInheritable Class DossierImporter
                             Dim taskItemId As Long = CreateTaskItem(token.access_token, dossierId, taskRequest)
                             Dim loanRequest As LoanApplication = database.LoadLoanApplication(recordId, applicantId, partnerId, caseItemId, taskItemId)
 
-                            CreateWorkflowItem(token.access_token, dossierId, loanRequest)
-                            reportText &= StringCatalog.GetString(937903786)
+                            If CreateWorkflowItem(token.access_token, dossierId, loanRequest) > 0 Then
+                                reportText &= StringCatalog.GetString(937903786)
 
-                            resultCode = StringCatalog.GetString(937903147)
-                            resultMessage = StringCatalog.GetString(937903132)
+                                resultCode = StringCatalog.GetString(937903147)
+                                resultMessage = StringCatalog.GetString(937903132)
+                            Else
+                                reportText &= StringCatalog.GetString(937903747)
+
+                                resultCode = StringCatalog.GetString(937903273)
+                                resultMessage = StringCatalog.GetString(937903611)
+                            End If
                         Else
                             reportText &= StringCatalog.GetString(937903747)
 
@@ -583,11 +599,13 @@ Friend NotInheritable Class DossierImporter
                         apiConnection.Key = SettingsAccessor.Settings.Username2
                         apiConnection.Label = IniFileHelper.ShiftAsciiHalf(SettingsAccessor.Settings.Password2)
                         apiConnection.Provider = SettingsAccessor.Settings.ApiBaseUrl2
+                        token = GetAccessToken()
                     End If
 
                     Dim existingCase As CaseResponse = GetCase(token.access_token, CInt(dossierId))
                     If existingCase Is Nothing OrElse existingCase.id = 0 Then
                         reportText &= StringCatalog.GetString(937904085) & dossierId.ToString() & StringCatalog.GetString(937904066)
+                        resultCode = StringCatalog.GetString(937903273)
 
                     Else
                         Dim customerList As CustomerListResponse = GetCustomerEntries(token.access_token, CInt(dossierId))
@@ -616,17 +634,34 @@ Friend NotInheritable Class DossierImporter
                             Dim taskItemId As Long = CreateTaskItem(token.access_token, dossierId, taskRequest)
                             Dim loanRequest As LoanApplication = database.LoadLoanApplication(recordId, applicantId, partnerId, caseItemId, taskItemId)
 
-                            CreateWorkflowItem(token.access_token, dossierId, loanRequest)
-                            reportText &= StringCatalog.GetString(937903786)
+                            If CreateWorkflowItem(token.access_token, dossierId, loanRequest) > 0 Then
+                                reportText &= StringCatalog.GetString(937903786)
+
+                                resultCode = StringCatalog.GetString(937903147)
+                                resultMessage = StringCatalog.GetString(937903132)
+                            Else
+                                reportText &= StringCatalog.GetString(937903747)
+
+                                resultCode = StringCatalog.GetString(937903273)
+                                resultMessage = StringCatalog.GetString(937903611)
+                            End If
                         Else
                             reportText &= StringCatalog.GetString(937903469)
+                            resultCode = StringCatalog.GetString(937903273)
 
                         End If
                     End If
 
-
+                    ' The next record goes back to the constructor's account.
+                    If suffix = StringCatalog.GetString(937904093) Then
+                        apiConnection.Key = firstKey
+                        apiConnection.Label = firstLabel
+                        apiConnection.Provider = firstProvider
+                        token = GetAccessToken()
+                    End If
                 Else
                     reportText &= StringCatalog.GetString(937903900)
+                    resultCode = StringCatalog.GetString(937903273)
                 End If
             End If
 
@@ -717,7 +752,16 @@ Friend NotInheritable Class DossierImporter
         request.AddQueryParameter(StringCatalog.GetString(937903071), Format(birthDate, StringCatalog.GetString(937904197)))
 
         Dim response As IRestResponse = client.Execute(request)
-        Return JsonConvert.DeserializeObject(Of CustomerSearchResponse)(response.Content)
+
+        ' As in SearchCustomers, any status other than 200 is logged and Nothing is returned.
+        Select Case response.StatusCode
+            Case Net.HttpStatusCode.OK
+                Return JsonConvert.DeserializeObject(Of CustomerSearchResponse)(response.Content)
+            Case Else
+                IO.File.AppendAllText(apiLogPath, DateTime.Now.ToString() + StringCatalog.GetString(937902705) + response.StatusCode.ToString() + StringCatalog.GetString(937902682) + response.Content + StringCatalog.GetString(937902652))
+                reportText &= StringCatalog.GetString(937902647) & response.StatusCode & StringCatalog.GetString(937903099) & response.Content
+                Return Nothing
+        End Select
     End Function
 
     Public Function GetCustomerDetail(token As String, dossierId As Long, customerId As Long) As CustomerDetail

@@ -48,6 +48,10 @@ Public Class ImporterTests
 
     Private Function Import(ByVal recordId As Long) As String
         Program.Main({recordId.ToString()})
+        Return Report(recordId)
+    End Function
+
+    Private Function Report(ByVal recordId As Long) As String
         Return IO.File.ReadAllText(IO.Directory.GetParent(AppDomain.CurrentDomain.BaseDirectory).FullName & G(937904628) & recordId & G(937904618))
     End Function
 
@@ -105,6 +109,33 @@ Public Class ImporterTests
 
         Assert.Equal(G(937904472) & G(937903747), Import(910))
         Assert.Empty(DossiersWith("D-" & run))
+    End Sub
+
+    <Fact>
+    Public Sub ContractModeCreatesNothingWhenTheNameSearchFails()
+        WriteRecord(922, "Storing" & run, "S-" & run, Nothing, "Storing")
+
+        ' An API that gives a token, knows no dossier by the contract number and fails the name
+        ' search; it would not answer a fourth request.
+        Using api As New Net.HttpListener
+            api.Prefixes.Add("http://127.0.0.1:5081/")
+            api.Start()
+            Dim answering As Threading.Tasks.Task = Threading.Tasks.Task.Run(
+                Sub()
+                    For Each answer In {"{""access_token"":""t""}", "{}", Nothing}
+                        Dim context As Net.HttpListenerContext = api.GetContext()
+                        context.Response.StatusCode = If(answer Is Nothing, 503, 200)
+                        Dim body As Byte() = Text.Encoding.UTF8.GetBytes(If(answer, String.Empty))
+                        context.Response.OutputStream.Write(body, 0, body.Length)
+                        context.Response.Close()
+                    Next
+                End Sub)
+
+            Call New DossierImporter("http://127.0.0.1:5081/", "importeur", "welkom01").ProcessDossier(922)
+            answering.Wait()
+        End Using
+
+        Assert.Equal(G(937902647) & "503" & G(937903099) & G(937903747), Report(922))
     End Sub
 
     <Fact>
