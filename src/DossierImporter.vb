@@ -103,14 +103,16 @@ Friend NotInheritable Class DossierImporter
 
                                     If caseItemId > 0 Then
                                         ' Only UpdateCaseStatus runs under this parameter set; the
-                                        ' block below switches back. The token is not refetched on
-                                        ' either side of the switch.
+                                        ' block below switches back. A token is fetched after each
+                                        ' switch.
                                         apiConnection.SetConnectionParameters(StringCatalog.GetString(937904556), StringCatalog.GetString(937904158), StringCatalog.GetString(937904145), StringCatalog.GetString(937904137))
+                                        token = GetAccessToken()
 
                                         ' The case item id is passed as the status id.
                                         UpdateCaseStatus(token.access_token, dossierId, caseItemId)
 
                                         apiConnection.SetConnectionParameters(StringCatalog.GetString(937904605), StringCatalog.GetString(937904158), StringCatalog.GetString(937904145), StringCatalog.GetString(937904137))
+                                        token = GetAccessToken()
 
                                         Dim phone As ContactInfo = database.LoadPhoneContact(record.ReferenceNumber)
                                         If Not phone Is Nothing Then
