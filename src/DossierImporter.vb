@@ -53,7 +53,7 @@ Friend NotInheritable Class DossierImporter
 
         ' With SearchContractNr on, an existing dossier is looked up by contract number, then by
         ' name and birth date. With it off, the dossier id comes from the record's remarks.
-        If SettingsAccessor.Settings.SearchContractNr Then
+        If My.Settings.SearchContractNr Then
             record = database.LoadCustomerRecord(recordId)
 
             ' An empty StatusCode only writes a report line.
@@ -259,8 +259,8 @@ Friend NotInheritable Class DossierImporter
                                 ' A positive WorkflowId setting closes the case with that
                                 ' workflow. This path has no database fallback, unlike the remarks
                                 ' path.
-                                If SettingsAccessor.Settings.WorkflowId > 0 Then
-                                    CloseCase(token.access_token, dossierId, workflowItemId, CLng(SettingsAccessor.Settings.WorkflowId))
+                                If My.Settings.WorkflowId > 0 Then
+                                    CloseCase(token.access_token, dossierId, workflowItemId, CLng(My.Settings.WorkflowId))
                                 End If
 
                                 ' The workflow item id is written back to the record only on this
@@ -299,9 +299,9 @@ Friend NotInheritable Class DossierImporter
                 ' account: host, Basic user and password are all replaced, and a token of that
                 ' account is fetched.
                 If suffix = StringCatalog.GetString(937904093) Then
-                    apiConnection.Key = SettingsAccessor.Settings.Username2
-                    apiConnection.Label = IniFileHelper.ShiftAsciiHalf(SettingsAccessor.Settings.Password2)
-                    apiConnection.Provider = SettingsAccessor.Settings.ApiBaseUrl2
+                    apiConnection.Key = My.Settings.Username2
+                    apiConnection.Label = IniFileHelper.ShiftAsciiHalf(My.Settings.Password2)
+                    apiConnection.Provider = My.Settings.ApiBaseUrl2
                     token = GetAccessToken()
                 End If
 
@@ -345,8 +345,8 @@ Friend NotInheritable Class DossierImporter
                         If workflowItemId > 0 Then
                             reportText &= StringCatalog.GetString(937903786)
 
-                            If SettingsAccessor.Settings.WorkflowId > 0 Then
-                                CloseCase(token.access_token, dossierId, workflowItemId, CLng(SettingsAccessor.Settings.WorkflowId))
+                            If My.Settings.WorkflowId > 0 Then
+                                CloseCase(token.access_token, dossierId, workflowItemId, CLng(My.Settings.WorkflowId))
                             Else
                                 ' This is the fallback when no WorkflowId is set. A Nothing value
                                 ' or a value of 0 or less skips the close. CInt throws if the
@@ -449,7 +449,7 @@ Friend NotInheritable Class DossierImporter
             End If
 
 
-            If SettingsAccessor.Settings.SearchContractNr Then
+            If My.Settings.SearchContractNr Then
                 record = database.LoadCustomerRecord(recordId)
 
                 If record.StatusCode.Length > 0 Then
@@ -598,9 +598,9 @@ Friend NotInheritable Class DossierImporter
                     suffix = remarks.Substring(remarks.Length - 1)
 
                     If suffix = StringCatalog.GetString(937904093) Then
-                        apiConnection.Key = SettingsAccessor.Settings.Username2
-                        apiConnection.Label = IniFileHelper.ShiftAsciiHalf(SettingsAccessor.Settings.Password2)
-                        apiConnection.Provider = SettingsAccessor.Settings.ApiBaseUrl2
+                        apiConnection.Key = My.Settings.Username2
+                        apiConnection.Label = IniFileHelper.ShiftAsciiHalf(My.Settings.Password2)
+                        apiConnection.Provider = My.Settings.ApiBaseUrl2
                         token = GetAccessToken()
                     End If
 

@@ -5,7 +5,7 @@ Module Program
     ''' </summary>
     <STAThread>
     Sub Main(ByVal args As String())
-        Dim importer As New DossierImporter(SettingsAccessor.Settings.ApiBaseUrl, SettingsAccessor.Settings.Username, IniFileHelper.ShiftAsciiHalf(SettingsAccessor.Settings.Password))
+        Dim importer As New DossierImporter(My.Settings.ApiBaseUrl, My.Settings.Username, IniFileHelper.ShiftAsciiHalf(My.Settings.Password))
 
         If args.Length = 0 Then
             importer.ShowConsoleReport()
