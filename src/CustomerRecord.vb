@@ -4,19 +4,19 @@ Public NotInheritable Class CustomerRecord
     ''' string.
     ''' </summary>
     Sub New()
-        StatusCode = String.Empty
-        Description = String.Empty
-        SecondaryDescription = String.Empty
+        ContractNumber = String.Empty
+        LastName = String.Empty
+        PartnerLastName = String.Empty
         Remarks = String.Empty
     End Sub
 
-    Public StatusCode As String
-    Public ReferenceNumber As Int64
-    Public Description As String
-    Public StartDate As DateTime
-    Public SecondaryReferenceNumber As Int64
-    Public SecondaryDescription As String
-    Public EndDate As DateTime
+    Public ContractNumber As String
+    Public ClientNumber As Int64
+    Public LastName As String
+    Public BirthDate As DateTime
+    Public PartnerClientNumber As Int64
+    Public PartnerLastName As String
+    Public PartnerBirthDate As DateTime
     Public Remarks As String
 
 End Class

@@ -147,16 +147,16 @@ Public NotInheritable Class DatabaseConnection
                         ' Column indexes follow the SELECT list: 0 is Meldcode, 1 datumTijd, 2
                         ' OpmerkingenInVolgwindown, 3 soortMeldcode, 4 Polisnummer, 5 Gebruiker.
                         If Not IsDBNull(reader.GetValue(0)) Then
-                            gegevens.Description = reader.GetValue(0)
+                            gegevens.LastName = reader.GetValue(0)
                         End If
                         If Not IsDBNull(reader.GetValue(1)) Then
-                            gegevens.StartDate = reader.GetValue(1)
+                            gegevens.BirthDate = reader.GetValue(1)
                         End If
                         If Not IsDBNull(reader.GetValue(2)) Then
-                            gegevens.StatusCode = reader.GetValue(2)
+                            gegevens.ContractNumber = reader.GetValue(2)
                         End If
                         If Not IsDBNull(reader.GetValue(4)) Then
-                            gegevens.ReferenceNumber = reader.GetValue(4)
+                            gegevens.ClientNumber = reader.GetValue(4)
                         End If
                         If Not IsDBNull(reader.GetValue(5)) Then
                             gegevens.Remarks = reader.GetValue(5)
@@ -164,13 +164,13 @@ Public NotInheritable Class DatabaseConnection
                     End If
                     If reader.Read Then
                         If Not IsDBNull(reader.GetValue(0)) Then
-                            gegevens.SecondaryDescription = reader.GetValue(0)
+                            gegevens.PartnerLastName = reader.GetValue(0)
                         End If
                         If Not IsDBNull(reader.GetValue(1)) Then
-                            gegevens.EndDate = reader.GetValue(1)
+                            gegevens.PartnerBirthDate = reader.GetValue(1)
                         End If
                         If Not IsDBNull(reader.GetValue(4)) Then
-                            gegevens.SecondaryReferenceNumber = reader.GetValue(4)
+                            gegevens.PartnerClientNumber = reader.GetValue(4)
                         End If
                     End If
                 End If

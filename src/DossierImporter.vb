@@ -56,9 +56,9 @@ Friend NotInheritable Class DossierImporter
         If My.Settings.SearchContractNr Then
             record = database.LoadCustomerRecord(recordId)
 
-            ' An empty StatusCode only writes a report line.
-            If record.StatusCode.Length > 0 Then
-                Dim contractSearch As CustomerSearchResponse = SearchCustomers(token.access_token, record.StatusCode)
+            ' An empty ContractNumber only writes a report line.
+            If record.ContractNumber.Length > 0 Then
+                Dim contractSearch As CustomerSearchResponse = SearchCustomers(token.access_token, record.ContractNumber)
                 Pause(1)
                 ' SearchCustomers returns Nothing on any status other than 200, after writing its
                 ' own API log and report lines. Nothing else is then done for this record.
@@ -67,7 +67,7 @@ Friend NotInheritable Class DossierImporter
                     ' contract number creates nothing and only writes the report line at the
                     ' matching Else.
                     If contractSearch._embedded Is Nothing Then
-                        Dim nameSearch As CustomerSearchResponse = SearchCustomersByBirthDate(token.access_token, record.Description, record.StartDate)
+                        Dim nameSearch As CustomerSearchResponse = SearchCustomersByBirthDate(token.access_token, record.LastName, record.BirthDate)
 
                         ' No dossier with this name and birth date either, so a new dossier,
                         ' applicant, case item and contact data are created.
@@ -90,14 +90,14 @@ Friend NotInheritable Class DossierImporter
                             If dossierId > 0 Then
                                 Pause(1)
 
-                                Dim person As PersonDetails = database.LoadPersonDetails(record.ReferenceNumber)
+                                Dim person As PersonDetails = database.LoadPersonDetails(record.ClientNumber)
 
                                 ' The applicant and the partner are posted with different role
                                 ' strings.
                                 applicantId = UploadDocument(token.access_token, dossierId, person, StringCatalog.GetString(937904583))
 
                                 If applicantId > 0 Then
-                                    Dim item As CaseItem = database.LoadCaseItem(record.ReferenceNumber)
+                                    Dim item As CaseItem = database.LoadCaseItem(record.ClientNumber)
 
                                     caseItemId = AddCaseItem(token.access_token, dossierId, applicantId, item)
 
@@ -114,42 +114,42 @@ Friend NotInheritable Class DossierImporter
                                         apiConnection.SetConnectionParameters(StringCatalog.GetString(937904605), StringCatalog.GetString(937904158), StringCatalog.GetString(937904145), StringCatalog.GetString(937904137))
                                         token = GetAccessToken()
 
-                                        Dim phone As ContactInfo = database.LoadPhoneContact(record.ReferenceNumber)
+                                        Dim phone As ContactInfo = database.LoadPhoneContact(record.ClientNumber)
                                         If Not phone Is Nothing Then
                                             AddRegistration(token.access_token, dossierId, applicantId, phone)
                                         End If
 
-                                        Dim contact As ContactInfo = database.LoadContactInfo(record.ReferenceNumber)
+                                        Dim contact As ContactInfo = database.LoadContactInfo(record.ClientNumber)
                                         If Not contact Is Nothing Then
                                             AddAttachment(token.access_token, dossierId, applicantId, contact)
                                         End If
 
-                                        Dim note As NoteRequest = database.LoadNote(record.ReferenceNumber)
+                                        Dim note As NoteRequest = database.LoadNote(record.ClientNumber)
                                         If Not note Is Nothing Then
                                             AddNote(token.access_token, dossierId, applicantId, note)
                                         End If
 
-                                        ' A non-empty SecondaryDescription means there is a
+                                        ' A non-empty PartnerLastName means there is a
                                         ' partner. Partner failures do not block the task and
                                         ' workflow step, which only checks dossier, applicant and
                                         ' case item.
-                                        If record.SecondaryDescription.Length > 0 Then
+                                        If record.PartnerLastName.Length > 0 Then
                                             Pause(1)
-                                            person = database.LoadPersonDetails(record.SecondaryReferenceNumber)
+                                            person = database.LoadPersonDetails(record.PartnerClientNumber)
                                             partnerId = UploadDocument(token.access_token, dossierId, person, StringCatalog.GetString(937904534))
 
                                             If partnerId > 0 Then
-                                                phone = database.LoadPhoneContact(record.SecondaryReferenceNumber)
+                                                phone = database.LoadPhoneContact(record.PartnerClientNumber)
                                                 If Not phone Is Nothing Then
                                                     AddRegistration(token.access_token, dossierId, partnerId, phone)
                                                 End If
 
-                                                contact = database.LoadContactInfo(record.SecondaryReferenceNumber)
+                                                contact = database.LoadContactInfo(record.PartnerClientNumber)
                                                 If Not contact Is Nothing Then
                                                     AddAttachment(token.access_token, dossierId, partnerId, contact)
                                                 End If
 
-                                                note = database.LoadNote(record.SecondaryReferenceNumber)
+                                                note = database.LoadNote(record.PartnerClientNumber)
                                                 If Not note Is Nothing Then
                                                     AddNote(token.access_token, dossierId, partnerId, note)
                                                 End If
@@ -172,7 +172,7 @@ Friend NotInheritable Class DossierImporter
                                     ' that format emits are compared. The loop does not stop at a
                                     ' hit, so if several entries match, the last one wins. `And`
                                     ' evaluates every operand, unlike AndAlso.
-                                    If record.Description.Length > 0 And entry.achternaam = record.Description And entry.geboortedatum.ToString(StringCatalog.GetString(937904516)) = record.StartDate.ToString(StringCatalog.GetString(937904516)) Then
+                                    If record.LastName.Length > 0 And entry.achternaam = record.LastName And entry.geboortedatum.ToString(StringCatalog.GetString(937904516)) = record.BirthDate.ToString(StringCatalog.GetString(937904516)) Then
                                         applicantId = entry.id
 
                                         Dim detail As CustomerDetail = GetCustomerDetail(token.access_token, dossierId, applicantId)
@@ -181,10 +181,10 @@ Friend NotInheritable Class DossierImporter
                                         caseItemId = detail.CaseItems()(0).id
                                     End If
 
-                                    ' The partner matches on SecondaryDescription and EndDate. One
+                                    ' The partner matches on PartnerLastName and PartnerBirthDate. One
                                     ' entry can set both applicantId and partnerId if its data
                                     ' fits both tests.
-                                    If record.SecondaryDescription.Length > 0 And entry.achternaam = record.SecondaryDescription And entry.geboortedatum.ToString(StringCatalog.GetString(937904516)) = record.EndDate.ToString(StringCatalog.GetString(937904516)) Then
+                                    If record.PartnerLastName.Length > 0 And entry.achternaam = record.PartnerLastName And entry.geboortedatum.ToString(StringCatalog.GetString(937904516)) = record.PartnerBirthDate.ToString(StringCatalog.GetString(937904516)) Then
                                         partnerId = entry.id
                                     End If
                                 Next
@@ -193,7 +193,7 @@ Friend NotInheritable Class DossierImporter
                                 ' while the record names one, so the partner is added here. The
                                 ' owner assignment posts the applicant's case item to the same
                                 ' path AddCaseItem uses.
-                                If applicantId > 0 And partnerId = 0 And record.SecondaryReferenceNumber > 0 Then
+                                If applicantId > 0 And partnerId = 0 And record.PartnerClientNumber > 0 Then
                                     Pause(1)
                                     apiConnection.SetConnectionParameters(StringCatalog.GetString(937904605), StringCatalog.GetString(937904158), StringCatalog.GetString(937904145), StringCatalog.GetString(937904137))
 
@@ -204,21 +204,21 @@ Friend NotInheritable Class DossierImporter
                                     assignment.type = StringCatalog.GetString(937904501)
 
                                     AssignDossierOwner(token.access_token, dossierId, applicantId, assignment)
-                                    Dim partner As PersonDetails = database.LoadPersonDetails(record.SecondaryReferenceNumber)
+                                    Dim partner As PersonDetails = database.LoadPersonDetails(record.PartnerClientNumber)
                                     partnerId = UploadDocument(token.access_token, dossierId, partner, StringCatalog.GetString(937904534))
 
                                     If partnerId > 0 Then
-                                        Dim partnerPhone As ContactInfo = database.LoadPhoneContact(record.SecondaryReferenceNumber)
+                                        Dim partnerPhone As ContactInfo = database.LoadPhoneContact(record.PartnerClientNumber)
                                         If Not partnerPhone Is Nothing Then
                                             AddRegistration(token.access_token, dossierId, partnerId, partnerPhone)
                                         End If
 
-                                        Dim partnerContact As ContactInfo = database.LoadContactInfo(record.SecondaryReferenceNumber)
+                                        Dim partnerContact As ContactInfo = database.LoadContactInfo(record.PartnerClientNumber)
                                         If Not partnerContact Is Nothing Then
                                             AddAttachment(token.access_token, dossierId, partnerId, partnerContact)
                                         End If
 
-                                        Dim partnerNote As NoteRequest = database.LoadNote(record.SecondaryReferenceNumber)
+                                        Dim partnerNote As NoteRequest = database.LoadNote(record.PartnerClientNumber)
                                         If Not partnerNote Is Nothing Then
                                             AddNote(token.access_token, dossierId, partnerId, partnerNote)
                                         End If
@@ -317,7 +317,7 @@ Friend NotInheritable Class DossierImporter
                     Dim customerList As CustomerListResponse = GetCustomerEntries(token.access_token, CInt(dossierId))
 
                     For Each entry In customerList.Applicants
-                        If record.Description.Length > 0 And entry.achternaam = record.Description And entry.geboortedatum.ToString(StringCatalog.GetString(937904516)) = record.StartDate.ToString(StringCatalog.GetString(937904516)) Then
+                        If record.LastName.Length > 0 And entry.achternaam = record.LastName And entry.geboortedatum.ToString(StringCatalog.GetString(937904516)) = record.BirthDate.ToString(StringCatalog.GetString(937904516)) Then
                             applicantId = entry.id
 
                             Dim detail As CustomerDetail = GetCustomerDetail(token.access_token, dossierId, applicantId)
@@ -325,7 +325,7 @@ Friend NotInheritable Class DossierImporter
 
                         End If
 
-                        If record.SecondaryDescription.Length > 0 And entry.achternaam = record.SecondaryDescription And entry.geboortedatum.ToString(StringCatalog.GetString(937904516)) = record.EndDate.ToString(StringCatalog.GetString(937904516)) Then
+                        If record.PartnerLastName.Length > 0 And entry.achternaam = record.PartnerLastName And entry.geboortedatum.ToString(StringCatalog.GetString(937904516)) = record.PartnerBirthDate.ToString(StringCatalog.GetString(937904516)) Then
                             partnerId = entry.id
 
                         End If
@@ -452,13 +452,13 @@ Friend NotInheritable Class DossierImporter
             If My.Settings.SearchContractNr Then
                 record = database.LoadCustomerRecord(recordId)
 
-                If record.StatusCode.Length > 0 Then
-                    Dim contractSearch As CustomerSearchResponse = SearchCustomers(token.access_token, record.StatusCode)
+                If record.ContractNumber.Length > 0 Then
+                    Dim contractSearch As CustomerSearchResponse = SearchCustomers(token.access_token, record.ContractNumber)
                     ' A failed search has written its status to the report.
                     If contractSearch Is Nothing Then
                         resultCode = StringCatalog.GetString(937903273)
                     ElseIf contractSearch._embedded Is Nothing Then
-                        Dim nameSearch As CustomerSearchResponse = SearchCustomersByBirthDate(token.access_token, record.Description, record.StartDate)
+                        Dim nameSearch As CustomerSearchResponse = SearchCustomersByBirthDate(token.access_token, record.LastName, record.BirthDate)
 
                         If nameSearch Is Nothing Then
                             ' The failed search has written its status to the report.
@@ -471,47 +471,47 @@ Friend NotInheritable Class DossierImporter
 
                             dossierId = CreateDossier(token.access_token, dossierRequest)
                             If dossierId > 0 Then
-                                person = database.LoadPersonDetails(record.ReferenceNumber)
+                                person = database.LoadPersonDetails(record.ClientNumber)
 
                                 applicantId = UploadDocument(token.access_token, dossierId, person, StringCatalog.GetString(937904583))
 
                                 If applicantId > 0 Then
-                                    Dim item As CaseItem = database.LoadCaseItem(record.ReferenceNumber)
+                                    Dim item As CaseItem = database.LoadCaseItem(record.ClientNumber)
 
                                     caseItemId = AddCaseItem(token.access_token, dossierId, applicantId, item)
 
                                     If caseItemId > 0 Then
-                                        Dim phone As ContactInfo = database.LoadPhoneContact(record.ReferenceNumber)
+                                        Dim phone As ContactInfo = database.LoadPhoneContact(record.ClientNumber)
                                         If Not phone Is Nothing Then
                                             AddRegistration(token.access_token, dossierId, applicantId, phone)
                                         End If
 
-                                        Dim contact As ContactInfo = database.LoadContactInfo(record.ReferenceNumber)
+                                        Dim contact As ContactInfo = database.LoadContactInfo(record.ClientNumber)
                                         If Not contact Is Nothing Then
                                             AddAttachment(token.access_token, dossierId, applicantId, contact)
                                         End If
 
-                                        Dim note As NoteRequest = database.LoadNote(record.ReferenceNumber)
+                                        Dim note As NoteRequest = database.LoadNote(record.ClientNumber)
                                         If Not note Is Nothing Then
                                             AddNote(token.access_token, dossierId, applicantId, note)
                                         End If
 
-                                        If record.SecondaryDescription.Length > 0 Then
-                                            person = database.LoadPersonDetails(record.SecondaryReferenceNumber)
+                                        If record.PartnerLastName.Length > 0 Then
+                                            person = database.LoadPersonDetails(record.PartnerClientNumber)
                                             partnerId = UploadDocument(token.access_token, dossierId, person, StringCatalog.GetString(937904534))
 
                                             If partnerId > 0 Then
-                                                phone = database.LoadPhoneContact(record.SecondaryReferenceNumber)
+                                                phone = database.LoadPhoneContact(record.PartnerClientNumber)
                                                 If Not phone Is Nothing Then
                                                     AddRegistration(token.access_token, dossierId, partnerId, phone)
                                                 End If
 
-                                                contact = database.LoadContactInfo(record.SecondaryReferenceNumber)
+                                                contact = database.LoadContactInfo(record.PartnerClientNumber)
                                                 If Not contact Is Nothing Then
                                                     AddAttachment(token.access_token, dossierId, partnerId, contact)
                                                 End If
 
-                                                note = database.LoadNote(record.SecondaryReferenceNumber)
+                                                note = database.LoadNote(record.PartnerClientNumber)
                                                 If Not note Is Nothing Then
                                                     AddNote(token.access_token, dossierId, partnerId, note)
                                                 End If
@@ -527,14 +527,14 @@ Friend NotInheritable Class DossierImporter
                                 Dim customerList As CustomerListResponse = GetCustomerEntries(token.access_token, CInt(dossierId))
 
                                 For Each entry In customerList.Applicants
-                                    If record.Description.Length > 0 And entry.achternaam = record.Description And entry.geboortedatum.ToString(StringCatalog.GetString(937904516)) = record.StartDate.ToString(StringCatalog.GetString(937904516)) Then
+                                    If record.LastName.Length > 0 And entry.achternaam = record.LastName And entry.geboortedatum.ToString(StringCatalog.GetString(937904516)) = record.BirthDate.ToString(StringCatalog.GetString(937904516)) Then
                                         applicantId = entry.id
 
                                         Dim detail As CustomerDetail = GetCustomerDetail(token.access_token, dossierId, applicantId)
                                         caseItemId = detail.CaseItems()(0).id
                                     End If
 
-                                    If record.SecondaryDescription.Length > 0 And entry.achternaam = record.SecondaryDescription And entry.geboortedatum.ToString(StringCatalog.GetString(937904516)) = record.EndDate.ToString(StringCatalog.GetString(937904516)) Then
+                                    If record.PartnerLastName.Length > 0 And entry.achternaam = record.PartnerLastName And entry.geboortedatum.ToString(StringCatalog.GetString(937904516)) = record.PartnerBirthDate.ToString(StringCatalog.GetString(937904516)) Then
                                         partnerId = entry.id
                                     End If
                                 Next
@@ -613,7 +613,7 @@ Friend NotInheritable Class DossierImporter
                         Dim customerList As CustomerListResponse = GetCustomerEntries(token.access_token, CInt(dossierId))
 
                         For Each entry In customerList.Applicants
-                            If record.Description.Length > 0 And entry.achternaam = record.Description And entry.geboortedatum.ToString(StringCatalog.GetString(937904516)) = record.StartDate.ToString(StringCatalog.GetString(937904516)) Then
+                            If record.LastName.Length > 0 And entry.achternaam = record.LastName And entry.geboortedatum.ToString(StringCatalog.GetString(937904516)) = record.BirthDate.ToString(StringCatalog.GetString(937904516)) Then
                                 applicantId = entry.id
 
                                 Dim detail As CustomerDetail = GetCustomerDetail(token.access_token, dossierId, applicantId)
@@ -621,7 +621,7 @@ Friend NotInheritable Class DossierImporter
 
                             End If
 
-                            If record.SecondaryDescription.Length > 0 And entry.achternaam = record.SecondaryDescription And entry.geboortedatum.ToString(StringCatalog.GetString(937904516)) = record.EndDate.ToString(StringCatalog.GetString(937904516)) Then
+                            If record.PartnerLastName.Length > 0 And entry.achternaam = record.PartnerLastName And entry.geboortedatum.ToString(StringCatalog.GetString(937904516)) = record.PartnerBirthDate.ToString(StringCatalog.GetString(937904516)) Then
                                 partnerId = entry.id
 
                             End If

@@ -9,14 +9,14 @@ Public Class DatabaseConnectionTests
 
         Dim record As CustomerRecord = New DatabaseConnection().LoadCustomerRecord(801)
 
-        Assert.Equal("Jansen", record.Description)
-        Assert.Equal(New DateTime(1980, 5, 1), record.StartDate)
-        Assert.Equal("C-801", record.StatusCode)
-        Assert.Equal(811L, record.ReferenceNumber)
+        Assert.Equal("Jansen", record.LastName)
+        Assert.Equal(New DateTime(1980, 5, 1), record.BirthDate)
+        Assert.Equal("C-801", record.ContractNumber)
+        Assert.Equal(811L, record.ClientNumber)
         Assert.Equal("12345 B", record.Remarks)
-        Assert.Equal("de Vries", record.SecondaryDescription)
-        Assert.Equal(New DateTime(1979, 2, 3), record.EndDate)
-        Assert.Equal(812L, record.SecondaryReferenceNumber)
+        Assert.Equal("de Vries", record.PartnerLastName)
+        Assert.Equal(New DateTime(1979, 2, 3), record.PartnerBirthDate)
+        Assert.Equal(812L, record.PartnerClientNumber)
     End Sub
 
     <Fact>
