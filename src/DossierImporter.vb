@@ -17,11 +17,10 @@ Friend NotInheritable Class DossierImporter
         apiLogPath = String.Format(AppDomain.CurrentDomain.BaseDirectory & StringCatalog.GetString(937904222), DateTime.Today.ToString(StringCatalog.GetString(937904197)))
 
         apiConnection = New ConnectionSettings()
-        apiConnection.Key = userName
-        ' Label holds the password; GetAccessToken sends it as the Basic auth password with Key as
-        ' the user.
-        apiConnection.Label = password
-        apiConnection.Provider = apiBaseUrl
+        apiConnection.LoginName = userName
+        ' GetAccessToken sends LoginName and LoginPassword as the Basic auth user and password.
+        apiConnection.LoginPassword = password
+        apiConnection.BaseUrl = apiBaseUrl
 
         ' This is the initial parameter set; ProcessBatch restores it for every record.
         apiConnection.SetConnectionParameters(StringCatalog.GetString(937904182), StringCatalog.GetString(937904158), StringCatalog.GetString(937904145), StringCatalog.GetString(937904137))
@@ -299,9 +298,9 @@ Friend NotInheritable Class DossierImporter
                 ' account: host, Basic user and password are all replaced, and a token of that
                 ' account is fetched.
                 If suffix = StringCatalog.GetString(937904093) Then
-                    apiConnection.Key = My.Settings.Username2
-                    apiConnection.Label = IniFileHelper.ShiftAsciiHalf(My.Settings.Password2)
-                    apiConnection.Provider = My.Settings.ApiBaseUrl2
+                    apiConnection.LoginName = My.Settings.Username2
+                    apiConnection.LoginPassword = IniFileHelper.ShiftAsciiHalf(My.Settings.Password2)
+                    apiConnection.BaseUrl = My.Settings.ApiBaseUrl2
                     token = GetAccessToken()
                 End If
 
@@ -406,7 +405,7 @@ Friend NotInheritable Class DossierImporter
         Dim recordId As Long
         Dim resultCode As String, resultMessage As String
         Dim progress As Decimal
-        Dim firstKey As String = apiConnection.Key, firstLabel As String = apiConnection.Label, firstProvider As String = apiConnection.Provider
+        Dim firstLoginName As String = apiConnection.LoginName, firstLoginPassword As String = apiConnection.LoginPassword, firstBaseUrl As String = apiConnection.BaseUrl
         For index = 1 To recordCount
             ' Every record waits about one second before any request, so 250 records spend at
             ' least about 250 s in pauses.
@@ -598,9 +597,9 @@ Friend NotInheritable Class DossierImporter
                     suffix = remarks.Substring(remarks.Length - 1)
 
                     If suffix = StringCatalog.GetString(937904093) Then
-                        apiConnection.Key = My.Settings.Username2
-                        apiConnection.Label = IniFileHelper.ShiftAsciiHalf(My.Settings.Password2)
-                        apiConnection.Provider = My.Settings.ApiBaseUrl2
+                        apiConnection.LoginName = My.Settings.Username2
+                        apiConnection.LoginPassword = IniFileHelper.ShiftAsciiHalf(My.Settings.Password2)
+                        apiConnection.BaseUrl = My.Settings.ApiBaseUrl2
                         token = GetAccessToken()
                     End If
 
@@ -656,9 +655,9 @@ Friend NotInheritable Class DossierImporter
 
                     ' The next record goes back to the constructor's account.
                     If suffix = StringCatalog.GetString(937904093) Then
-                        apiConnection.Key = firstKey
-                        apiConnection.Label = firstLabel
-                        apiConnection.Provider = firstProvider
+                        apiConnection.LoginName = firstLoginName
+                        apiConnection.LoginPassword = firstLoginPassword
+                        apiConnection.BaseUrl = firstBaseUrl
                         token = GetAccessToken()
                     End If
                 Else
@@ -680,7 +679,7 @@ Friend NotInheritable Class DossierImporter
     End Sub
 
     Public Function GetCustomerSearchResults(token As String) As CustomerSearchResponse
-        Dim client As New RestClient(apiConnection.Provider)
+        Dim client As New RestClient(apiConnection.BaseUrl)
         Dim request As New RestRequest(StringCatalog.GetString(937902833), Method.GET)
 
         ' ServicePointManager settings are process-wide. TLS 1.2 is not in the default protocol
@@ -695,7 +694,7 @@ Friend NotInheritable Class DossierImporter
     End Function
 
     Public Function GetCase(token As String, dossierId As Integer) As CaseResponse
-        Dim client As New RestClient(apiConnection.Provider)
+        Dim client As New RestClient(apiConnection.BaseUrl)
         Dim request As New RestRequest(StringCatalog.GetString(937902786) & dossierId.ToString(), Method.GET)
 
         System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
@@ -707,7 +706,7 @@ Friend NotInheritable Class DossierImporter
     End Function
 
     Public Function GetCustomerEntries(token As String, dossierId As Integer) As CustomerListResponse
-        Dim client As New RestClient(apiConnection.Provider)
+        Dim client As New RestClient(apiConnection.BaseUrl)
         Dim request As New RestRequest(StringCatalog.GetString(937902786) & dossierId.ToString() & StringCatalog.GetString(937902753), Method.GET)
 
         System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
@@ -719,7 +718,7 @@ Friend NotInheritable Class DossierImporter
     End Function
 
     Public Function SearchCustomers(token As String, contractNumber As String) As CustomerSearchResponse
-        Dim client As New RestClient(apiConnection.Provider)
+        Dim client As New RestClient(apiConnection.BaseUrl)
         Dim request As New RestRequest(StringCatalog.GetString(937902786), Method.GET)
 
         System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
@@ -743,7 +742,7 @@ Friend NotInheritable Class DossierImporter
     End Function
 
     Public Function SearchCustomersByBirthDate(token As String, lastName As String, birthDate As DateTime) As CustomerSearchResponse
-        Dim client As New RestClient(apiConnection.Provider)
+        Dim client As New RestClient(apiConnection.BaseUrl)
         Dim request As New RestRequest(StringCatalog.GetString(937902786), Method.GET)
 
         System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
@@ -767,7 +766,7 @@ Friend NotInheritable Class DossierImporter
     End Function
 
     Public Function GetCustomerDetail(token As String, dossierId As Long, customerId As Long) As CustomerDetail
-        Dim client As New RestClient(apiConnection.Provider)
+        Dim client As New RestClient(apiConnection.BaseUrl)
         Dim request As New RestRequest(StringCatalog.GetString(937902786) & dossierId.ToString() & StringCatalog.GetString(937903051) & customerId.ToString() & StringCatalog.GetString(937903023), Method.GET)
 
         System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
@@ -786,7 +785,7 @@ Friend NotInheritable Class DossierImporter
     Public Function CreateDossier(token As String, dossier As NewCase) As Long
         Dim createdId As Long = 0
 
-        Dim client As New RestClient(apiConnection.Provider)
+        Dim client As New RestClient(apiConnection.BaseUrl)
         Dim request As New RestRequest(StringCatalog.GetString(937902833), Method.POST)
 
         Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
@@ -837,7 +836,7 @@ Friend NotInheritable Class DossierImporter
     Public Function UploadDocument(token As String, dossierId As Long, details As PersonDetails, role As String) As Long
         Dim createdId As Long = 0
 
-        Dim client As New RestClient(apiConnection.Provider)
+        Dim client As New RestClient(apiConnection.BaseUrl)
         Dim request As New RestRequest(StringCatalog.GetString(937902786) & dossierId.ToString() & StringCatalog.GetString(937902753), Method.POST)
 
         Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
@@ -886,7 +885,7 @@ Friend NotInheritable Class DossierImporter
     Public Function AddRegistration(token As String, dossierId As Long, customerId As Long, phone As ContactInfo) As Long
         Dim createdId As Long = 0
 
-        Dim client As New RestClient(apiConnection.Provider)
+        Dim client As New RestClient(apiConnection.BaseUrl)
         Dim request As New RestRequest(StringCatalog.GetString(937902786) & dossierId.ToString() & StringCatalog.GetString(937903051) & customerId.ToString() & StringCatalog.GetString(937902261), Method.POST)
 
         System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
@@ -931,7 +930,7 @@ Friend NotInheritable Class DossierImporter
     Public Function AddAttachment(token As String, dossierId As Long, customerId As Long, contact As ContactInfo) As Long
         Dim createdId As Long = 0
 
-        Dim client As New RestClient(apiConnection.Provider)
+        Dim client As New RestClient(apiConnection.BaseUrl)
         Dim request As New RestRequest(StringCatalog.GetString(937902786) & dossierId.ToString() & StringCatalog.GetString(937903051) & customerId.ToString() & StringCatalog.GetString(937902185), Method.POST)
 
         System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
@@ -977,7 +976,7 @@ Friend NotInheritable Class DossierImporter
     Public Function AddNote(token As String, dossierId As Long, customerId As Long, note As NoteRequest) As Long
         Dim createdId As Long = 0
 
-        Dim client As New RestClient(apiConnection.Provider)
+        Dim client As New RestClient(apiConnection.BaseUrl)
         Dim request As New RestRequest(StringCatalog.GetString(937902786) & dossierId.ToString() & StringCatalog.GetString(937903051) & customerId.ToString() & StringCatalog.GetString(937902123), Method.POST)
 
         System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
@@ -1025,7 +1024,7 @@ Friend NotInheritable Class DossierImporter
     Public Function AddCaseItem(token As String, dossierId As Long, customerId As Long, item As CaseItem) As Long
         Dim createdId As Long = 0
 
-        Dim client As New RestClient(apiConnection.Provider)
+        Dim client As New RestClient(apiConnection.BaseUrl)
         Dim request As New RestRequest(StringCatalog.GetString(937902786) & dossierId.ToString() & StringCatalog.GetString(937903051) & customerId.ToString() & StringCatalog.GetString(937903023), Method.POST)
 
         System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
@@ -1072,7 +1071,7 @@ Friend NotInheritable Class DossierImporter
     Public Function AssignDossierOwner(token As String, dossierId As Long, customerId As Long, assignment As OwnerAssignment) As Long
         Dim createdId As Long = 0
 
-        Dim client As New RestClient(apiConnection.Provider)
+        Dim client As New RestClient(apiConnection.BaseUrl)
         Dim request As New RestRequest(StringCatalog.GetString(937902786) & dossierId.ToString() & StringCatalog.GetString(937903051) & customerId.ToString() & StringCatalog.GetString(937903023), Method.POST)
 
         System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
@@ -1120,7 +1119,7 @@ Friend NotInheritable Class DossierImporter
     Public Function CreateWorkflowItem(token As String, dossierId As Integer, loanRequest As LoanApplication) As Integer
         Dim createdId As Long = 0
 
-        Dim client As New RestClient(apiConnection.Provider)
+        Dim client As New RestClient(apiConnection.BaseUrl)
         Dim request As New RestRequest(StringCatalog.GetString(937902786) & dossierId.ToString() & StringCatalog.GetString(937902470), Method.POST)
 
         System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
@@ -1164,7 +1163,7 @@ Friend NotInheritable Class DossierImporter
     Public Function CreateTaskItem(token As String, dossierId As Integer, taskRequest As NameRequest) As Integer
         Dim createdId As Long = 0
 
-        Dim client As New RestClient(apiConnection.Provider)
+        Dim client As New RestClient(apiConnection.BaseUrl)
         Dim request As New RestRequest(StringCatalog.GetString(937902786) & dossierId.ToString() & StringCatalog.GetString(937902401), Method.POST)
         request.AddQueryParameter(StringCatalog.GetString(937902807), token)
         request.AddHeader(StringCatalog.GetString(937903007), StringCatalog.GetString(937902961))
@@ -1213,7 +1212,7 @@ Friend NotInheritable Class DossierImporter
     Public Function CloseCase(token As String, dossierId As Integer, itemId As Long, workflowId As Long) As Integer
         Dim createdId As Long = 0
 
-        Dim client As New RestClient(apiConnection.Provider)
+        Dim client As New RestClient(apiConnection.BaseUrl)
         Dim parameters As New ParameterSet
 
         Dim request As New RestRequest(StringCatalog.GetString(937902786) & dossierId.ToString() & StringCatalog.GetString(937902337) & itemId.ToString() & StringCatalog.GetString(937909990), Method.POST)
@@ -1264,7 +1263,7 @@ Friend NotInheritable Class DossierImporter
     ''' Always returns True. The outcome shows only in the API log and in reportText.
     ''' </summary>
     Public Function UpdateCaseStatus(token As String, dossierId As Long, statusId As Long) As Boolean
-        Dim client As New RestClient(apiConnection.Provider)
+        Dim client As New RestClient(apiConnection.BaseUrl)
         Dim request As New RestRequest(StringCatalog.GetString(937902786) & dossierId.ToString(), Method.PATCH)
 
         System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
@@ -1302,7 +1301,7 @@ Friend NotInheritable Class DossierImporter
     Public Function SetCaseSubject(token As String, dossierId As Integer, subject As ContactEntry) As Integer
         Dim createdId As Long = 0
 
-        Dim client As New RestClient(apiConnection.Provider)
+        Dim client As New RestClient(apiConnection.BaseUrl)
         Dim request As New RestRequest(StringCatalog.GetString(937902786) & dossierId.ToString() & StringCatalog.GetString(937910221), Method.POST)
 
         request.AddQueryParameter(StringCatalog.GetString(937902807), token)
@@ -1337,8 +1336,8 @@ Friend NotInheritable Class DossierImporter
 
     ''' <summary>
     ''' Installs the certificate callback and the TLS settings process-wide, then posts the
-    ''' connection values with Basic auth from Key and Label. The body is deserialized without a
-    ''' status check.
+    ''' connection values with Basic auth from LoginName and LoginPassword. The body is
+    ''' deserialized without a status check.
     ''' </summary>
     Public Function GetAccessToken() As TokenResponse
         ConfigureCertificateCallback()
@@ -1347,8 +1346,8 @@ Friend NotInheritable Class DossierImporter
         Net.ServicePointManager.Expect100Continue = True
         Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
 
-        Dim client As New RestClient(apiConnection.Provider)
-        client.Authenticator = New HttpBasicAuthenticator(apiConnection.Key, apiConnection.Label)
+        Dim client As New RestClient(apiConnection.BaseUrl)
+        client.Authenticator = New HttpBasicAuthenticator(apiConnection.LoginName, apiConnection.LoginPassword)
 
         Dim request As New RestRequest(StringCatalog.GetString(937910140), Method.POST)
         request.AddParameter(StringCatalog.GetString(937910118), apiConnection.Database)

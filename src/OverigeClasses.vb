@@ -12,16 +12,16 @@ Public NotInheritable Class ContactEntry
 End Class
 
 Public NotInheritable Class ConnectionSettings
-    Public Key As String
-    Public Label As String
+    Public LoginName As String
+    Public LoginPassword As String
     Public Server As String
     Public Database As String
     Public UserName As String
     Public Password As String
-    Public Provider As String
+    Public BaseUrl As String
 
     ''' <summary>
-    ''' Sets only server, database, user and password; Key, Label and Provider keep their previous
+    ''' Sets only server, database, user and password; LoginName, LoginPassword and BaseUrl keep their previous
     ''' values.
     ''' </summary>
     Public Sub SetConnectionParameters(ByVal serverNaam As String, ByVal databaseNaam As String, ByVal gebruiker As String, ByVal wachtwoord As String)
