@@ -11,7 +11,7 @@ Public NotInheritable Class CustomerDetail
     ''' <summary>
     ''' The addresses of _embedded; throws when the response has no _embedded.
     ''' </summary>
-    Public ReadOnly Property CaseItems As List(Of Address)
+    Public ReadOnly Property Addresses As List(Of Address)
         Get
             Return _embedded.adressen
         End Get
@@ -25,7 +25,7 @@ End Class
 ''' <summary>
 ''' An address posted under a customer.
 ''' </summary>
-Public NotInheritable Class CaseItem
+Public NotInheritable Class AddressDetails
     Public straat As String
     Public huisnummer As String
     Public postcode As String

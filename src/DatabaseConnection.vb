@@ -189,7 +189,7 @@ Public NotInheritable Class DatabaseConnection
     ''' </summary>
     ''' <param name="klantnummer">Het klantnummer waarop de query gebaseerd moet worden.</param>
     ''' <returns>De gegevens opgehaald vanuit de database.</returns>
-    Public Function LoadSingleValue(ByVal klantnummer As Int64) As String
+    Public Function LoadAccountNumber(ByVal klantnummer As Int64) As String
         Dim SVN As String = String.Empty
 
         If openDatabase() Then
@@ -576,8 +576,8 @@ Public NotInheritable Class DatabaseConnection
     ''' <summary>
     ''' Haalt het adres van een klant op.
     ''' </summary>
-    Public Function LoadCaseItem(ByVal klantnummer As Int64) As CaseItem
-        Dim adres As New CaseItem
+    Public Function LoadAddressDetails(ByVal klantnummer As Int64) As AddressDetails
+        Dim adres As New AddressDetails
         Dim reader As OdbcDataReader = eersteRijOphalen("SELECT straat, huisnummer, postcode, woonplaats FROM klantdossiers WHERE klantnummer = ?", klantnummer)
 
         If Not reader Is Nothing Then

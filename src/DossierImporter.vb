@@ -35,7 +35,7 @@ Friend NotInheritable Class DossierImporter
         Dim dossierId As Long = Nothing,
             applicantId As Long = Nothing,
             partnerId As Long = Nothing,
-            caseItemId As Long = Nothing
+            addressId As Long = Nothing
 
         Dim record As New CustomerRecord()
         Dim database As New DatabaseConnection
@@ -69,7 +69,7 @@ Friend NotInheritable Class DossierImporter
                         Dim nameSearch As CustomerSearchResponse = SearchCustomersByBirthDate(token.access_token, record.LastName, record.BirthDate)
 
                         ' No dossier with this name and birth date either, so a new dossier,
-                        ' applicant, case item and contact data are created.
+                        ' applicant, address and contact data are created.
                         If nameSearch Is Nothing Then
                             ' The failed search has written its status to the report; nothing is
                             ' created.
@@ -93,34 +93,34 @@ Friend NotInheritable Class DossierImporter
 
                                 ' The applicant and the partner are posted with different role
                                 ' strings.
-                                applicantId = UploadDocument(token.access_token, dossierId, person, StringCatalog.GetString(937904583))
+                                applicantId = AddCustomer(token.access_token, dossierId, person, StringCatalog.GetString(937904583))
 
                                 If applicantId > 0 Then
-                                    Dim item As CaseItem = database.LoadCaseItem(record.ClientNumber)
+                                    Dim address As AddressDetails = database.LoadAddressDetails(record.ClientNumber)
 
-                                    caseItemId = AddCaseItem(token.access_token, dossierId, applicantId, item)
+                                    addressId = AddAddress(token.access_token, dossierId, applicantId, address)
 
-                                    If caseItemId > 0 Then
+                                    If addressId > 0 Then
                                         ' Only UpdateCaseStatus runs under this parameter set; the
                                         ' block below switches back. A token is fetched after each
                                         ' switch.
                                         apiConnection.SetConnectionParameters(StringCatalog.GetString(937904556), StringCatalog.GetString(937904158), StringCatalog.GetString(937904145), StringCatalog.GetString(937904137))
                                         token = GetAccessToken()
 
-                                        ' The case item id is passed as the status id.
-                                        UpdateCaseStatus(token.access_token, dossierId, caseItemId)
+                                        ' The address id is passed as the status id.
+                                        UpdateCaseStatus(token.access_token, dossierId, addressId)
 
                                         apiConnection.SetConnectionParameters(StringCatalog.GetString(937904605), StringCatalog.GetString(937904158), StringCatalog.GetString(937904145), StringCatalog.GetString(937904137))
                                         token = GetAccessToken()
 
                                         Dim phone As ContactInfo = database.LoadPhoneContact(record.ClientNumber)
                                         If Not phone Is Nothing Then
-                                            AddRegistration(token.access_token, dossierId, applicantId, phone)
+                                            AddPhone(token.access_token, dossierId, applicantId, phone)
                                         End If
 
                                         Dim contact As ContactInfo = database.LoadContactInfo(record.ClientNumber)
                                         If Not contact Is Nothing Then
-                                            AddAttachment(token.access_token, dossierId, applicantId, contact)
+                                            AddContact(token.access_token, dossierId, applicantId, contact)
                                         End If
 
                                         Dim note As NoteRequest = database.LoadNote(record.ClientNumber)
@@ -131,21 +131,21 @@ Friend NotInheritable Class DossierImporter
                                         ' A non-empty PartnerLastName means there is a
                                         ' partner. Partner failures do not block the task and
                                         ' workflow step, which only checks dossier, applicant and
-                                        ' case item.
+                                        ' address.
                                         If record.PartnerLastName.Length > 0 Then
                                             Pause(1)
                                             person = database.LoadPersonDetails(record.PartnerClientNumber)
-                                            partnerId = UploadDocument(token.access_token, dossierId, person, StringCatalog.GetString(937904534))
+                                            partnerId = AddCustomer(token.access_token, dossierId, person, StringCatalog.GetString(937904534))
 
                                             If partnerId > 0 Then
                                                 phone = database.LoadPhoneContact(record.PartnerClientNumber)
                                                 If Not phone Is Nothing Then
-                                                    AddRegistration(token.access_token, dossierId, partnerId, phone)
+                                                    AddPhone(token.access_token, dossierId, partnerId, phone)
                                                 End If
 
                                                 contact = database.LoadContactInfo(record.PartnerClientNumber)
                                                 If Not contact Is Nothing Then
-                                                    AddAttachment(token.access_token, dossierId, partnerId, contact)
+                                                    AddContact(token.access_token, dossierId, partnerId, contact)
                                                 End If
 
                                                 note = database.LoadNote(record.PartnerClientNumber)
@@ -175,9 +175,9 @@ Friend NotInheritable Class DossierImporter
                                         applicantId = entry.id
 
                                         Dim detail As CustomerDetail = GetCustomerDetail(token.access_token, dossierId, applicantId)
-                                        ' Takes the first case item of the matched applicant. An
-                                        ' empty CaseItems list, or a Nothing detail, throws.
-                                        caseItemId = detail.CaseItems()(0).id
+                                        ' Takes the first address of the matched applicant. An
+                                        ' empty Addresses list, or a Nothing detail, throws.
+                                        addressId = detail.Addresses()(0).id
                                     End If
 
                                     ' The partner matches on PartnerLastName and PartnerBirthDate. One
@@ -190,8 +190,8 @@ Friend NotInheritable Class DossierImporter
 
                                 ' The dossier already holds the applicant but not the partner,
                                 ' while the record names one, so the partner is added here. The
-                                ' owner assignment posts the applicant's case item to the same
-                                ' path AddCaseItem uses.
+                                ' owner assignment posts the applicant's address to the same
+                                ' path AddAddress uses.
                                 If applicantId > 0 And partnerId = 0 And record.PartnerClientNumber > 0 Then
                                     Pause(1)
                                     apiConnection.SetConnectionParameters(StringCatalog.GetString(937904605), StringCatalog.GetString(937904158), StringCatalog.GetString(937904145), StringCatalog.GetString(937904137))
@@ -199,22 +199,22 @@ Friend NotInheritable Class DossierImporter
                                     token = GetAccessToken()
 
                                     Dim assignment As New OwnerAssignment()
-                                    assignment.id = caseItemId
+                                    assignment.id = addressId
                                     assignment.type = StringCatalog.GetString(937904501)
 
                                     AssignDossierOwner(token.access_token, dossierId, applicantId, assignment)
                                     Dim partner As PersonDetails = database.LoadPersonDetails(record.PartnerClientNumber)
-                                    partnerId = UploadDocument(token.access_token, dossierId, partner, StringCatalog.GetString(937904534))
+                                    partnerId = AddCustomer(token.access_token, dossierId, partner, StringCatalog.GetString(937904534))
 
                                     If partnerId > 0 Then
                                         Dim partnerPhone As ContactInfo = database.LoadPhoneContact(record.PartnerClientNumber)
                                         If Not partnerPhone Is Nothing Then
-                                            AddRegistration(token.access_token, dossierId, partnerId, partnerPhone)
+                                            AddPhone(token.access_token, dossierId, partnerId, partnerPhone)
                                         End If
 
                                         Dim partnerContact As ContactInfo = database.LoadContactInfo(record.PartnerClientNumber)
                                         If Not partnerContact Is Nothing Then
-                                            AddAttachment(token.access_token, dossierId, partnerId, partnerContact)
+                                            AddContact(token.access_token, dossierId, partnerId, partnerContact)
                                         End If
 
                                         Dim partnerNote As NoteRequest = database.LoadNote(record.PartnerClientNumber)
@@ -229,9 +229,9 @@ Friend NotInheritable Class DossierImporter
                         End If
 
                         ' Task and workflow items are created only when dossier, applicant and
-                        ' case item all exist. The partner is optional; partnerId stays 0 without
+                        ' address all exist. The partner is optional; partnerId stays 0 without
                         ' one.
-                        If dossierId > 0 And applicantId > 0 And caseItemId > 0 Then
+                        If dossierId > 0 And applicantId > 0 And addressId > 0 Then
                             Pause(1)
                             apiConnection.SetConnectionParameters(StringCatalog.GetString(937904605), StringCatalog.GetString(937904158), StringCatalog.GetString(937904145), StringCatalog.GetString(937904137))
                             token = GetAccessToken()
@@ -249,7 +249,7 @@ Friend NotInheritable Class DossierImporter
                             ' The task item id goes into the loan application even when creation
                             ' failed and returned 0.
                             Dim taskItemId As Long = CreateTaskItem(token.access_token, dossierId, taskRequest)
-                            Dim loanRequest As LoanApplication = database.LoadLoanApplication(recordId, applicantId, partnerId, caseItemId, taskItemId)
+                            Dim loanRequest As LoanApplication = database.LoadLoanApplication(recordId, applicantId, partnerId, addressId, taskItemId)
 
                             Dim workflowItemId As Long = CreateWorkflowItem(token.access_token, dossierId, loanRequest)
                             If workflowItemId > 0 Then
@@ -320,7 +320,7 @@ Friend NotInheritable Class DossierImporter
                             applicantId = entry.id
 
                             Dim detail As CustomerDetail = GetCustomerDetail(token.access_token, dossierId, applicantId)
-                            caseItemId = detail.CaseItems()(0).id
+                            addressId = detail.Addresses()(0).id
 
                         End If
 
@@ -330,7 +330,7 @@ Friend NotInheritable Class DossierImporter
                         End If
                     Next
 
-                    If dossierId > 0 And applicantId > 0 And caseItemId > 0 Then
+                    If dossierId > 0 And applicantId > 0 And addressId > 0 Then
                         apiConnection.SetConnectionParameters(StringCatalog.GetString(937904605), StringCatalog.GetString(937904158), StringCatalog.GetString(937904145), StringCatalog.GetString(937904137))
                         token = GetAccessToken()
 
@@ -338,7 +338,7 @@ Friend NotInheritable Class DossierImporter
                         taskRequest.naam = StringCatalog.GetString(937903810)
                         Dim taskItemId As Long = CreateTaskItem(token.access_token, dossierId, taskRequest)
                         Dim workflowItemId As Long
-                        Dim loanRequest As LoanApplication = database.LoadLoanApplication(recordId, applicantId, partnerId, caseItemId, taskItemId)
+                        Dim loanRequest As LoanApplication = database.LoadLoanApplication(recordId, applicantId, partnerId, addressId, taskItemId)
 
                         workflowItemId = CreateWorkflowItem(token.access_token, dossierId, loanRequest)
                         If workflowItemId > 0 Then
@@ -392,7 +392,7 @@ Friend NotInheritable Class DossierImporter
         Dim dossierId As Long = Nothing,
             applicantId As Long = Nothing,
             partnerId As Long = Nothing,
-            caseItemId As Long = Nothing
+            addressId As Long = Nothing
 
         Dim record As New CustomerRecord()
         Dim database As New DatabaseConnection
@@ -435,7 +435,7 @@ Friend NotInheritable Class DossierImporter
             dossierId = 0
             applicantId = 0
             partnerId = 0
-            caseItemId = 0
+            addressId = 0
 
             ' Each record starts from the constructor's parameter set, because the previous record
             ' may have switched to another one.
@@ -472,22 +472,22 @@ Friend NotInheritable Class DossierImporter
                             If dossierId > 0 Then
                                 person = database.LoadPersonDetails(record.ClientNumber)
 
-                                applicantId = UploadDocument(token.access_token, dossierId, person, StringCatalog.GetString(937904583))
+                                applicantId = AddCustomer(token.access_token, dossierId, person, StringCatalog.GetString(937904583))
 
                                 If applicantId > 0 Then
-                                    Dim item As CaseItem = database.LoadCaseItem(record.ClientNumber)
+                                    Dim address As AddressDetails = database.LoadAddressDetails(record.ClientNumber)
 
-                                    caseItemId = AddCaseItem(token.access_token, dossierId, applicantId, item)
+                                    addressId = AddAddress(token.access_token, dossierId, applicantId, address)
 
-                                    If caseItemId > 0 Then
+                                    If addressId > 0 Then
                                         Dim phone As ContactInfo = database.LoadPhoneContact(record.ClientNumber)
                                         If Not phone Is Nothing Then
-                                            AddRegistration(token.access_token, dossierId, applicantId, phone)
+                                            AddPhone(token.access_token, dossierId, applicantId, phone)
                                         End If
 
                                         Dim contact As ContactInfo = database.LoadContactInfo(record.ClientNumber)
                                         If Not contact Is Nothing Then
-                                            AddAttachment(token.access_token, dossierId, applicantId, contact)
+                                            AddContact(token.access_token, dossierId, applicantId, contact)
                                         End If
 
                                         Dim note As NoteRequest = database.LoadNote(record.ClientNumber)
@@ -497,17 +497,17 @@ Friend NotInheritable Class DossierImporter
 
                                         If record.PartnerLastName.Length > 0 Then
                                             person = database.LoadPersonDetails(record.PartnerClientNumber)
-                                            partnerId = UploadDocument(token.access_token, dossierId, person, StringCatalog.GetString(937904534))
+                                            partnerId = AddCustomer(token.access_token, dossierId, person, StringCatalog.GetString(937904534))
 
                                             If partnerId > 0 Then
                                                 phone = database.LoadPhoneContact(record.PartnerClientNumber)
                                                 If Not phone Is Nothing Then
-                                                    AddRegistration(token.access_token, dossierId, partnerId, phone)
+                                                    AddPhone(token.access_token, dossierId, partnerId, phone)
                                                 End If
 
                                                 contact = database.LoadContactInfo(record.PartnerClientNumber)
                                                 If Not contact Is Nothing Then
-                                                    AddAttachment(token.access_token, dossierId, partnerId, contact)
+                                                    AddContact(token.access_token, dossierId, partnerId, contact)
                                                 End If
 
                                                 note = database.LoadNote(record.PartnerClientNumber)
@@ -530,7 +530,7 @@ Friend NotInheritable Class DossierImporter
                                         applicantId = entry.id
 
                                         Dim detail As CustomerDetail = GetCustomerDetail(token.access_token, dossierId, applicantId)
-                                        caseItemId = detail.CaseItems()(0).id
+                                        addressId = detail.Addresses()(0).id
                                     End If
 
                                     If record.PartnerLastName.Length > 0 And entry.achternaam = record.PartnerLastName And entry.geboortedatum.ToString(StringCatalog.GetString(937904516)) = record.PartnerBirthDate.ToString(StringCatalog.GetString(937904516)) Then
@@ -544,7 +544,7 @@ Friend NotInheritable Class DossierImporter
                             End If
                         End If
 
-                        If dossierId > 0 And applicantId > 0 And caseItemId > 0 Then
+                        If dossierId > 0 And applicantId > 0 And addressId > 0 Then
 
                             apiConnection.SetConnectionParameters(StringCatalog.GetString(937904605), StringCatalog.GetString(937904158), StringCatalog.GetString(937904145), StringCatalog.GetString(937904137))
                             token = GetAccessToken()
@@ -552,7 +552,7 @@ Friend NotInheritable Class DossierImporter
                             Dim taskRequest As New NameRequest()
                             taskRequest.naam = StringCatalog.GetString(937903810)
                             Dim taskItemId As Long = CreateTaskItem(token.access_token, dossierId, taskRequest)
-                            Dim loanRequest As LoanApplication = database.LoadLoanApplication(recordId, applicantId, partnerId, caseItemId, taskItemId)
+                            Dim loanRequest As LoanApplication = database.LoadLoanApplication(recordId, applicantId, partnerId, addressId, taskItemId)
 
                             If CreateWorkflowItem(token.access_token, dossierId, loanRequest) > 0 Then
                                 reportText &= StringCatalog.GetString(937903786)
@@ -616,7 +616,7 @@ Friend NotInheritable Class DossierImporter
                                 applicantId = entry.id
 
                                 Dim detail As CustomerDetail = GetCustomerDetail(token.access_token, dossierId, applicantId)
-                                caseItemId = detail.CaseItems()(0).id
+                                addressId = detail.Addresses()(0).id
 
                             End If
 
@@ -626,14 +626,14 @@ Friend NotInheritable Class DossierImporter
                             End If
                         Next
 
-                        If dossierId > 0 And applicantId > 0 And caseItemId > 0 Then
+                        If dossierId > 0 And applicantId > 0 And addressId > 0 Then
                             apiConnection.SetConnectionParameters(StringCatalog.GetString(937904605), StringCatalog.GetString(937904158), StringCatalog.GetString(937904145), StringCatalog.GetString(937904137))
                             token = GetAccessToken()
 
                             Dim taskRequest As New NameRequest()
                             taskRequest.naam = StringCatalog.GetString(937903810)
                             Dim taskItemId As Long = CreateTaskItem(token.access_token, dossierId, taskRequest)
-                            Dim loanRequest As LoanApplication = database.LoadLoanApplication(recordId, applicantId, partnerId, caseItemId, taskItemId)
+                            Dim loanRequest As LoanApplication = database.LoadLoanApplication(recordId, applicantId, partnerId, addressId, taskItemId)
 
                             If CreateWorkflowItem(token.access_token, dossierId, loanRequest) > 0 Then
                                 reportText &= StringCatalog.GetString(937903786)
@@ -678,7 +678,7 @@ Friend NotInheritable Class DossierImporter
         Clipboard.SetText(StringCatalog.GetString(937902846))
     End Sub
 
-    Public Function GetCustomerSearchResults(token As String) As CustomerSearchResponse
+    Public Function GetCases(token As String) As CustomerSearchResponse
         Dim client As New RestClient(apiConnection.BaseUrl)
         Dim request As New RestRequest(StringCatalog.GetString(937902833), Method.GET)
 
@@ -833,7 +833,7 @@ Friend NotInheritable Class DossierImporter
     ''' Posts a person to the dossier's customer list with a role query parameter and returns the
     ''' new customer id, or 0.
     ''' </summary>
-    Public Function UploadDocument(token As String, dossierId As Long, details As PersonDetails, role As String) As Long
+    Public Function AddCustomer(token As String, dossierId As Long, details As PersonDetails, role As String) As Long
         Dim createdId As Long = 0
 
         Dim client As New RestClient(apiConnection.BaseUrl)
@@ -882,7 +882,7 @@ Friend NotInheritable Class DossierImporter
     ''' <summary>
     ''' Posts phone data under one customer of the dossier and returns the created id, or 0.
     ''' </summary>
-    Public Function AddRegistration(token As String, dossierId As Long, customerId As Long, phone As ContactInfo) As Long
+    Public Function AddPhone(token As String, dossierId As Long, customerId As Long, phone As ContactInfo) As Long
         Dim createdId As Long = 0
 
         Dim client As New RestClient(apiConnection.BaseUrl)
@@ -927,7 +927,7 @@ Friend NotInheritable Class DossierImporter
     ''' <summary>
     ''' Posts contact data under one customer of the dossier and returns the created id, or 0.
     ''' </summary>
-    Public Function AddAttachment(token As String, dossierId As Long, customerId As Long, contact As ContactInfo) As Long
+    Public Function AddContact(token As String, dossierId As Long, customerId As Long, contact As ContactInfo) As Long
         Dim createdId As Long = 0
 
         Dim client As New RestClient(apiConnection.BaseUrl)
@@ -1018,10 +1018,10 @@ Friend NotInheritable Class DossierImporter
     End Function
 
     ''' <summary>
-    ''' Posts a case item under one customer and returns its id, or 0. ProcessDossier needs this id
+    ''' Posts an address under one customer and returns its id, or 0. ProcessDossier needs this id
     ''' before it creates task or workflow items.
     ''' </summary>
-    Public Function AddCaseItem(token As String, dossierId As Long, customerId As Long, item As CaseItem) As Long
+    Public Function AddAddress(token As String, dossierId As Long, customerId As Long, address As AddressDetails) As Long
         Dim createdId As Long = 0
 
         Dim client As New RestClient(apiConnection.BaseUrl)
@@ -1034,12 +1034,12 @@ Friend NotInheritable Class DossierImporter
 
         Dim jsonSettings As New JsonSerializerSettings()
         jsonSettings.NullValueHandling = NullValueHandling.Ignore
-        request.AddParameter(StringCatalog.GetString(937902961), JsonConvert.SerializeObject(item, jsonSettings), ParameterType.RequestBody)
+        request.AddParameter(StringCatalog.GetString(937902961), JsonConvert.SerializeObject(address, jsonSettings), ParameterType.RequestBody)
 
         Dim response As IRestResponse = client.Execute(request)
 
         IO.File.AppendAllText(apiLogPath, DateTime.Now.ToString() + StringCatalog.GetString(937902552))
-        IO.File.AppendAllText(apiLogPath, DateTime.Now.ToString() + StringCatalog.GetString(937902927) + JsonConvert.SerializeObject(item, jsonSettings) + StringCatalog.GetString(937902906))
+        IO.File.AppendAllText(apiLogPath, DateTime.Now.ToString() + StringCatalog.GetString(937902927) + JsonConvert.SerializeObject(address, jsonSettings) + StringCatalog.GetString(937902906))
         IO.File.AppendAllText(apiLogPath, DateTime.Now.ToString() + StringCatalog.GetString(937902899) & response.StatusCode & StringCatalog.GetString(937902872) + response.Content + StringCatalog.GetString(937902652))
 
         If response.StatusCode = System.Net.HttpStatusCode.Created Then
@@ -1066,7 +1066,7 @@ Friend NotInheritable Class DossierImporter
     End Function
 
     ''' <summary>
-    ''' Posts to the same path as AddCaseItem, with an OwnerAssignment body.
+    ''' Posts to the same path as AddAddress, with an OwnerAssignment body.
     ''' </summary>
     Public Function AssignDossierOwner(token As String, dossierId As Long, customerId As Long, assignment As OwnerAssignment) As Long
         Dim createdId As Long = 0
@@ -1408,7 +1408,7 @@ Friend NotInheritable Class DossierImporter
         System.Console.WriteLine(StringCatalog.GetString(937909446))
         System.Console.WriteLine(String.Empty)
 
-        Dim results As CustomerSearchResponse = GetCustomerSearchResults(token.access_token)
+        Dim results As CustomerSearchResponse = GetCases(token.access_token)
         System.Console.WriteLine(StringCatalog.GetString(937909380))
         System.Console.WriteLine(StringCatalog.GetString(937909446))
         ' A response without Cases throws here.

@@ -33,11 +33,11 @@ Public Class DatabaseConnectionTests
     End Sub
 
     <Fact>
-    Public Sub LoadSingleValueReadsTheAccountNumber()
+    Public Sub LoadAccountNumberReadsTheClientsAccount()
         TestDatabase.Clear(805)
         TestDatabase.Run("INSERT INTO klantdossiers (klantnummer, rekeningnummer) VALUES (805, 'NL91ABNA0417164300')")
 
-        Assert.Equal("NL91ABNA0417164300", New DatabaseConnection().LoadSingleValue(805))
+        Assert.Equal("NL91ABNA0417164300", New DatabaseConnection().LoadAccountNumber(805))
     End Sub
 
     <Fact>

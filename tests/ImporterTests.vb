@@ -86,7 +86,7 @@ Public Class ImporterTests
 
         ' The new dossier's id can't be read back under the catalog stand-in, so the job stops there.
         Assert.Equal(G(937903747), Import(904))
-        Assert.Contains(importer.GetCustomerSearchResults(token).Cases, Function(found) found.omschrijving = "Nieuw " & run)
+        Assert.Contains(importer.GetCases(token).Cases, Function(found) found.omschrijving = "Nieuw " & run)
     End Sub
 
     <Fact>

@@ -29,12 +29,12 @@ Public Class LoaderTests
     End Sub
 
     <Fact>
-    Public Sub LoadCaseItemReadsTheAddress()
+    Public Sub LoadAddressDetailsReadsTheAddress()
         WriteClient(704, DBNull.Value, DBNull.Value)
 
-        Dim item As CaseItem = New DatabaseConnection().LoadCaseItem(704)
+        Dim address As AddressDetails = New DatabaseConnection().LoadAddressDetails(704)
 
-        Assert.Equal({"Dorpsstraat", "12a", "1234 AB", "Utrecht"}, {item.straat, item.huisnummer, item.postcode, item.woonplaats})
+        Assert.Equal({"Dorpsstraat", "12a", "1234 AB", "Utrecht"}, {address.straat, address.huisnummer, address.postcode, address.woonplaats})
     End Sub
 
     <Fact>
