@@ -259,7 +259,7 @@ Friend NotInheritable Class DossierImporter
                                 ' workflow. This path has no database fallback, unlike the remarks
                                 ' path.
                                 If My.Settings.WorkflowId > 0 Then
-                                    CloseCase(token.access_token, dossierId, workflowItemId, CLng(My.Settings.WorkflowId))
+                                    CloseCase(token.access_token, dossierId, workflowItemId, My.Settings.WorkflowId)
                                 End If
 
                                 ' The workflow item id is written back to the record only on this
@@ -345,7 +345,7 @@ Friend NotInheritable Class DossierImporter
                             reportText &= StringCatalog.GetString(937903786)
 
                             If My.Settings.WorkflowId > 0 Then
-                                CloseCase(token.access_token, dossierId, workflowItemId, CLng(My.Settings.WorkflowId))
+                                CloseCase(token.access_token, dossierId, workflowItemId, My.Settings.WorkflowId)
                             Else
                                 ' This is the fallback when no WorkflowId is set. A Nothing value
                                 ' or a value of 0 or less skips the close. CInt throws if the
@@ -806,8 +806,7 @@ Friend NotInheritable Class DossierImporter
         If response.StatusCode = System.Net.HttpStatusCode.Created Then
             For Each header In response.Headers
                 If header.Name = StringCatalog.GetString(937902865) Then
-                    Dim idPattern As String = StringCatalog.GetString(937902848)
-                    Dim idRegex As New Text.RegularExpressions.Regex(idPattern)
+                    Dim idRegex As New Text.RegularExpressions.Regex(StringCatalog.GetString(937902848))
                     Dim idMatch As Text.RegularExpressions.Match = idRegex.Match(CType(header.Value, String))
                     If idMatch.Success Then
                         ' The id is taken from regex group 1 and converted implicitly from String
@@ -858,8 +857,7 @@ Friend NotInheritable Class DossierImporter
         If response.StatusCode = System.Net.HttpStatusCode.Created Then
             For Each header In response.Headers
                 If header.Name = StringCatalog.GetString(937902865) Then
-                    Dim idPattern As String = StringCatalog.GetString(937902848)
-                    Dim idRegex As New Text.RegularExpressions.Regex(idPattern)
+                    Dim idRegex As New Text.RegularExpressions.Regex(StringCatalog.GetString(937902848))
                     Dim idMatch As Text.RegularExpressions.Match = idRegex.Match(CType(header.Value, String))
                     If idMatch.Success Then
 
@@ -905,8 +903,7 @@ Friend NotInheritable Class DossierImporter
         If response.StatusCode = System.Net.HttpStatusCode.Created Then
             For Each header In response.Headers
                 If header.Name = StringCatalog.GetString(937902865) Then
-                    Dim idPattern As String = StringCatalog.GetString(937902848)
-                    Dim idRegex As New Text.RegularExpressions.Regex(idPattern)
+                    Dim idRegex As New Text.RegularExpressions.Regex(StringCatalog.GetString(937902848))
                     Dim idMatch As Text.RegularExpressions.Match = idRegex.Match(CType(header.Value, String))
                     If idMatch.Success Then
                         createdId = idMatch.Groups(1).Value
@@ -951,8 +948,7 @@ Friend NotInheritable Class DossierImporter
         If response.StatusCode = System.Net.HttpStatusCode.Created Then
             For Each header In response.Headers
                 If header.Name = StringCatalog.GetString(937902865) Then
-                    Dim idPattern As String = StringCatalog.GetString(937902848)
-                    Dim idRegex As New Text.RegularExpressions.Regex(idPattern)
+                    Dim idRegex As New Text.RegularExpressions.Regex(StringCatalog.GetString(937902848))
                     Dim idMatch As Text.RegularExpressions.Match = idRegex.Match(CType(header.Value, String))
                     If idMatch.Success Then
                         createdId = idMatch.Groups(1).Value
@@ -998,8 +994,7 @@ Friend NotInheritable Class DossierImporter
             For Each header In response.Headers
                 If header.Name = StringCatalog.GetString(937902865) Then
 
-                    Dim idPattern As String = StringCatalog.GetString(937902848)
-                    Dim idRegex As New Text.RegularExpressions.Regex(idPattern)
+                    Dim idRegex As New Text.RegularExpressions.Regex(StringCatalog.GetString(937902848))
                     Dim idMatch As Text.RegularExpressions.Match = idRegex.Match(CType(header.Value, String))
                     If idMatch.Success Then
                         createdId = idMatch.Groups(1).Value
@@ -1046,8 +1041,7 @@ Friend NotInheritable Class DossierImporter
             For Each header In response.Headers
                 If header.Name = StringCatalog.GetString(937902865) Then
 
-                    Dim idPattern As String = StringCatalog.GetString(937902848)
-                    Dim idRegex As New Text.RegularExpressions.Regex(idPattern)
+                    Dim idRegex As New Text.RegularExpressions.Regex(StringCatalog.GetString(937902848))
                     Dim idMatch As Text.RegularExpressions.Match = idRegex.Match(CType(header.Value, String))
                     If idMatch.Success Then
                         createdId = idMatch.Groups(1).Value
@@ -1093,8 +1087,7 @@ Friend NotInheritable Class DossierImporter
             For Each header In response.Headers
                 If header.Name = StringCatalog.GetString(937902865) Then
 
-                    Dim idPattern As String = StringCatalog.GetString(937902848)
-                    Dim idRegex As New Text.RegularExpressions.Regex(idPattern)
+                    Dim idRegex As New Text.RegularExpressions.Regex(StringCatalog.GetString(937902848))
                     Dim idMatch As Text.RegularExpressions.Match = idRegex.Match(CType(header.Value, String))
                     If idMatch.Success Then
                         createdId = idMatch.Groups(1).Value
@@ -1141,8 +1134,7 @@ Friend NotInheritable Class DossierImporter
             For Each header In response.Headers
                 If header.Name = StringCatalog.GetString(937902865) Then
 
-                    Dim idPattern As String = StringCatalog.GetString(937902848)
-                    Dim idRegex As New Text.RegularExpressions.Regex(idPattern)
+                    Dim idRegex As New Text.RegularExpressions.Regex(StringCatalog.GetString(937902848))
                     Dim idMatch As Text.RegularExpressions.Match = idRegex.Match(CType(header.Value, String))
                     If idMatch.Success Then
                         createdId = idMatch.Groups(1).Value
@@ -1186,8 +1178,7 @@ Friend NotInheritable Class DossierImporter
             For Each header In response.Headers
                 If header.Name = StringCatalog.GetString(937902865) Then
 
-                    Dim idPattern As String = StringCatalog.GetString(937902848)
-                    Dim idRegex As New Text.RegularExpressions.Regex(idPattern)
+                    Dim idRegex As New Text.RegularExpressions.Regex(StringCatalog.GetString(937902848))
                     Dim idMatch As Text.RegularExpressions.Match = idRegex.Match(CType(header.Value, String))
                     If idMatch.Success Then
                         createdId = idMatch.Groups(1).Value
@@ -1237,8 +1228,7 @@ Friend NotInheritable Class DossierImporter
             For Each header In response.Headers
                 If header.Name = StringCatalog.GetString(937902865) Then
 
-                    Dim idPattern As String = StringCatalog.GetString(937902848)
-                    Dim idRegex As New Text.RegularExpressions.Regex(idPattern)
+                    Dim idRegex As New Text.RegularExpressions.Regex(StringCatalog.GetString(937902848))
                     Dim idMatch As Text.RegularExpressions.Match = idRegex.Match(CType(header.Value, String))
                     If idMatch.Success Then
                         createdId = idMatch.Groups(1).Value
@@ -1366,10 +1356,8 @@ Friend NotInheritable Class DossierImporter
     ''' Adds an action header and a status line to reportText when statusCode is non-empty. Adds the
     ''' validation messages when content is non-empty. A non-empty content must be a validation
     ''' error body with _embedded.errors; any other JSON leaves _embedded as Nothing and throws.
-    ''' Callers pass expressions to the ByRef parameters, so VB passes temporaries and nothing is
-    ''' written back.
     ''' </summary>
-    Private Sub AppendError(action As String, ByRef statusCode As String, ByRef content As String)
+    Private Sub AppendError(action As String, statusCode As String, content As String)
         Dim validation As New ValidationErrorResponse()
         Dim messages As String = String.Empty
 
@@ -1425,11 +1413,11 @@ Friend NotInheritable Class DossierImporter
 
 #Region "class methods"
     ''' <summary>
-    ''' Declared without an As clause, so it returns Object. A trailing separator is stripped first,
-    ''' because Directory.GetParent on a path that ends in a separator returns that same folder
-    ''' rather than its parent. An empty folder string throws on the Substring.
+    ''' A trailing separator is stripped first, because Directory.GetParent on a path that ends in a
+    ''' separator returns that same folder rather than its parent. An empty folder string throws on
+    ''' the Substring.
     ''' </summary>
-    Private Function GetParentDirectory(folder As String)
+    Private Function GetParentDirectory(folder As String) As String
         If folder.Substring(folder.Length - 1) = StringCatalog.GetString(937909252) Then
             folder = folder.Substring(0, folder.Length - 1)
         End If

@@ -4,7 +4,7 @@ Public NotInheritable Class IniFileHelper
         ' longer.
         Dim sb As Text.StringBuilder = New Text.StringBuilder(500)
 
-        Dim i As Integer = GetPrivateProfileString(Section, Key, String.Empty, sb, sb.Capacity, Path)
+        GetPrivateProfileString(Section, Key, String.Empty, sb, sb.Capacity, Path)
 
         ReadIniValue = sb.ToString
         ' An empty value and a missing key both give Def, because the API is passed an empty
