@@ -253,7 +253,7 @@ Public NotInheritable Class DatabaseConnection
                         cmdToExecute.Parameters.Clear()
                         cmdToExecute.Parameters.AddWithValue("Klantnummer", klantnummer)
                         cmdToExecute.Parameters.AddWithValue("Polisnummer", polisnummer)
-                        cmdToExecute.Parameters.AddWithValue("2", 0)
+                        cmdToExecute.Parameters.AddWithValue("Meldcode", 0)
                         cmdToExecute.Parameters.AddWithValue("soortmeldcode", 4)
                         cmdToExecute.Parameters.AddWithValue("datumtijd", Now)
                         cmdToExecute.Parameters.AddWithValue("Opmerkingeninvolgwindown", opmerkingeninVolgWindow)
@@ -460,15 +460,14 @@ Public NotInheritable Class DatabaseConnection
     End Function
 
     ''' <summary>
-    ''' Returns the first column of the first row, or sqlBestand when the connection fails, no row
-    ''' exists or the value is null.
+    ''' Returns the first column of the first row, or standaardWaarde when the connection fails, no
+    ''' row exists or the value is null.
     ''' </summary>
-    Private Function enkeleWaardeMeerdereResultatenZoeken(ByVal velddefinitie As String, ByVal zoekwaarde As String, ByVal sqlBestand As String) As String
-        'Dit zoekt in de database, haalt de enige waarde uit de zoekkolom op, gebaseerd op de zoekwaarde in de kolom waar de gewenste data zich ook bevind.
-        Dim reader_result As String = sqlBestand
+    Private Function enkeleWaardeMeerdereResultatenZoeken(ByVal kolom As String, ByVal tabel As String, ByVal standaardWaarde As String) As String
+        Dim reader_result As String = standaardWaarde
 
         If openDatabase() Then
-            Dim sql As String = "SELECT " & velddefinitie.ToLower & " FROM " & zoekwaarde.ToLower & ";"
+            Dim sql As String = "SELECT " & kolom.ToLower & " FROM " & tabel.ToLower & ";"
             Dim reader As OdbcDataReader
             Dim cmdToExecute As OdbcCommand = New OdbcCommand(sql, Connection)
 
@@ -485,7 +484,7 @@ Public NotInheritable Class DatabaseConnection
         Return reader_result
     End Function
 
-    Private Function VoegDefaultFolderToeAanDosierAls(ByVal klantnummer As Int64, ByVal klantFolderOmschrijving As String) As Boolean
+    Private Sub VoegDefaultFolderToeAanDosierAls(ByVal klantnummer As Int64, ByVal klantFolderOmschrijving As String)
         Dim sqlString As String
         Dim reader As OdbcDataReader
         Dim folderId As Int64
@@ -508,12 +507,12 @@ Public NotInheritable Class DatabaseConnection
                 sqlString = "Update dossiermappen SET omschrijving = ? WHERE id = ?"
                 cmdToExecute.CommandText = sqlString
                 cmdToExecute.Parameters.Clear()
-                cmdToExecute.Parameters.AddWithValue("DBUser", klantFolderOmschrijving)
-                cmdToExecute.Parameters.AddWithValue("Klantnummer", folderId)
+                cmdToExecute.Parameters.AddWithValue("omschrijving", klantFolderOmschrijving)
+                cmdToExecute.Parameters.AddWithValue("id", folderId)
                 cmdToExecute.ExecuteNonQuery()
             End If
         End If
-    End Function
+    End Sub
 
     ''' <summary>
     ''' Runs a query with one ? for the client number and returns its reader on the first row, or
