@@ -37,7 +37,7 @@ Friend NotInheritable Class DossierImporter
             partnerId As Long = Nothing,
             addressId As Long = Nothing
 
-        Dim record As New CustomerRecord()
+        Dim record As CustomerRecord
         Dim database As New DatabaseConnection
 
         ' There is one report file per record id, placed under the parent of the application
@@ -238,7 +238,7 @@ Friend NotInheritable Class DossierImporter
 
                             ' The subject is set only on this path; the remarks path and
                             ' ProcessBatch skip it.
-                            Dim subject As New ContactEntry
+                            Dim subject As New CaseSubject
                             subject.type = StringCatalog.GetString(937903840)
                             subject.naam = StringCatalog.GetString(937903828)
 
@@ -394,7 +394,7 @@ Friend NotInheritable Class DossierImporter
             partnerId As Long = Nothing,
             addressId As Long = Nothing
 
-        Dim record As New CustomerRecord()
+        Dim record As CustomerRecord
         Dim database As New DatabaseConnection
 
         Dim person As PersonDetails, batch As New DataSet
@@ -1288,7 +1288,7 @@ Friend NotInheritable Class DossierImporter
     ''' <summary>
     ''' createdId is never assigned, so this always returns 0. Success here is 200, not 201.
     ''' </summary>
-    Public Function SetCaseSubject(token As String, dossierId As Integer, subject As ContactEntry) As Integer
+    Public Function SetCaseSubject(token As String, dossierId As Integer, subject As CaseSubject) As Integer
         Dim createdId As Long = 0
 
         Dim client As New RestClient(apiConnection.BaseUrl)

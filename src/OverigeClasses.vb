@@ -6,7 +6,7 @@ End Class
 ''' <summary>
 ''' Holds the same two fields as ContactInfo, declared in the opposite order.
 ''' </summary>
-Public NotInheritable Class ContactEntry
+Public NotInheritable Class CaseSubject
     Public type As String
     Public naam As String
 End Class
