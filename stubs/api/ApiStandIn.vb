@@ -20,7 +20,7 @@ Module ApiStandIn
     Private ReadOnly dossierRoute As New Regex("^" & Escaped(937902786) & "(?<d>\d+?)(?<rest>|" & Escaped(937902753) & "|" & Escaped(937903051) & "(?<c>\d+?)(?:" & Escaped(937903023) & "|" & Escaped(937902261) & "|" & Escaped(937902185) & "|" & Escaped(937902123) & ")|" & Escaped(937902470) & "|" & Escaped(937902401) & "|" & Escaped(937910221) & "|" & Escaped(937902337) & "(?<i>\d+?)" & Escaped(937909990) & ")$")
 
     Private Class Reply
-        Public Status As Integer
+        Public Status As HttpStatusCode
         Public Body As JObject
         Public Location As String
     End Class
@@ -73,7 +73,7 @@ Module ApiStandIn
         If request.HttpMethod = "POST" AndAlso path = G(937910140) Then
             Return IssueToken(request.Headers("Authorization"))
         ElseIf Not tokens.Contains(If(request.QueryString(G(937902807)), String.Empty)) Then
-            Return New Reply With {.Status = 401}
+            Return New Reply With {.Status = HttpStatusCode.Unauthorized}
         End If
 
         Dim dossiers As String = G(937902833), dossier As String = G(937902786), customers As String = G(937902753), loans As String = G(937902470)
@@ -86,7 +86,7 @@ Module ApiStandIn
         If path = dossiers Then
             If request.HttpMethod = "POST" Then
                 Dim reply As Reply = Create(dossiers, body, "omschrijving", dossier)
-                If reply.Status = 201 Then
+                If reply.Status = HttpStatusCode.Created Then
                     Items(dossiers).Last()("aanmaakdatum") = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss")
                 End If
                 Return reply
@@ -95,7 +95,7 @@ Module ApiStandIn
         ElseIf path = dossier Then
             Return Search(query)
         ElseIf found Is Nothing Then
-            Return New Reply With {.Status = 404}
+            Return New Reply With {.Status = HttpStatusCode.NotFound}
         ElseIf rest.Length = 0 Then
             If request.HttpMethod = "PATCH" Then
                 Dim changes As JObject = Parse(body)
@@ -104,11 +104,11 @@ Module ApiStandIn
                 End If
                 found.Merge(changes)
             End If
-            Return New Reply With {.Status = 200, .Body = found}
+            Return New Reply With {.Status = HttpStatusCode.OK, .Body = found}
         ElseIf rest = customers Then
             If request.HttpMethod = "POST" Then
                 Dim reply As Reply = Create(path, body, "achternaam", dossierPath & G(937903051))
-                If reply.Status = 201 Then
+                If reply.Status = HttpStatusCode.Created Then
                     Items(path).Last()("rol") = query(G(937902304))
                 End If
                 Return reply
@@ -116,7 +116,7 @@ Module ApiStandIn
             Return Embedded("particulier", Items(path))
         ElseIf m.Groups("c").Success Then
             If Find(dossierPath & customers, m.Groups("c").Value) Is Nothing Then
-                Return New Reply With {.Status = 404}
+                Return New Reply With {.Status = HttpStatusCode.NotFound}
             ElseIf request.HttpMethod = "GET" Then
                 Return Embedded("adressen", Items(path))
             End If
@@ -125,14 +125,14 @@ Module ApiStandIn
             Return Create(path, body, Nothing, dossierPath & G(937902337))
         ElseIf rest = G(937910221) Then
             Dim reply As Reply = Create(path, body, Nothing, path)
-            Return If(reply.Status = 201, New Reply With {.Status = 200}, reply)
+            Return If(reply.Status = HttpStatusCode.Created, New Reply With {.Status = HttpStatusCode.OK}, reply)
         ElseIf m.Groups("i").Success Then
             Dim loan As JObject = Find(dossierPath & loans, m.Groups("i").Value)
             If loan Is Nothing Then
-                Return New Reply With {.Status = 404}
+                Return New Reply With {.Status = HttpStatusCode.NotFound}
             End If
             loan("actie") = query(G(937909975))
-            Return New Reply With {.Status = 204}
+            Return New Reply With {.Status = HttpStatusCode.NoContent}
         End If
 
         ' The task items.
@@ -150,10 +150,10 @@ Module ApiStandIn
             If accounts.ContainsKey(user) AndAlso accounts(user) = pair.Substring(user.Length + 1) Then
                 Dim token As String = Guid.NewGuid().ToString("N")
                 tokens.Add(token)
-                Return New Reply With {.Status = 200, .Body = New JObject(New JProperty("access_token", token))}
+                Return New Reply With {.Status = HttpStatusCode.OK, .Body = New JObject(New JProperty("access_token", token))}
             End If
         End If
-        Return New Reply With {.Status = 401}
+        Return New Reply With {.Status = HttpStatusCode.Unauthorized}
     End Function
 
     ''' <summary>
@@ -206,7 +206,7 @@ Module ApiStandIn
         If entries.Count > 0 Then
             body("_embedded") = New JObject(New JProperty(name, New JArray(entries)))
         End If
-        Return New Reply With {.Status = 200, .Body = body}
+        Return New Reply With {.Status = HttpStatusCode.OK, .Body = body}
     End Function
 
     Private Function Parse(ByVal body As String) As JObject
@@ -232,11 +232,11 @@ Module ApiStandIn
         lastId += 1
         entry("id") = lastId
         Items(collection).Add(entry)
-        Return New Reply With {.Status = 201, .Location = itemPath & lastId}
+        Return New Reply With {.Status = HttpStatusCode.Created, .Location = itemPath & lastId}
     End Function
 
     Private Function Invalid(ByVal field As String, ByVal message As String) As Reply
         Dim errorDetail As New JObject(New JProperty("path", field), New JProperty("message", message))
-        Return New Reply With {.Status = 400, .Body = New JObject(New JProperty("_embedded", New JObject(New JProperty("errors", New JArray(errorDetail)))))}
+        Return New Reply With {.Status = HttpStatusCode.BadRequest, .Body = New JObject(New JProperty("_embedded", New JObject(New JProperty("errors", New JArray(errorDetail)))))}
     End Function
 End Module
