@@ -180,9 +180,9 @@ Friend NotInheritable Class DossierImporter
                                         addressId = detail.Addresses()(0).id
                                     End If
 
-                                    ' The partner matches on PartnerLastName and PartnerBirthDate. One
-                                    ' entry can set both applicantId and partnerId if its data
-                                    ' fits both tests.
+                                    ' The partner matches on PartnerLastName and
+                                    ' PartnerBirthDate. One entry can set both applicantId and
+                                    ' partnerId if its data fits both tests.
                                     If record.PartnerLastName.Length > 0 And entry.achternaam = record.PartnerLastName And entry.geboortedatum.ToString(StringCatalog.GetString(937904516)) = record.PartnerBirthDate.ToString(StringCatalog.GetString(937904516)) Then
                                         partnerId = entry.id
                                     End If

@@ -21,8 +21,8 @@ Public NotInheritable Class ConnectionSettings
     Public BaseUrl As String
 
     ''' <summary>
-    ''' Sets only server, database, user and password; LoginName, LoginPassword and BaseUrl keep their previous
-    ''' values.
+    ''' Sets only server, database, user and password; LoginName, LoginPassword and BaseUrl keep
+    ''' their previous values.
     ''' </summary>
     Public Sub SetConnectionParameters(ByVal serverNaam As String, ByVal databaseNaam As String, ByVal gebruiker As String, ByVal wachtwoord As String)
         Server = serverNaam
